@@ -80,11 +80,11 @@ Public Class frmYourMain
             aaaStart()
             TextBoxLimit.Text = mMaxFileNumber.ToString
 
-            YourDir_Icons = Icons
+            gIcons = Icons
 
-            ' FullPath joins node texts with YourDir_Seperator. The export splits on it, and the
+            ' FullPath joins node texts with gSep. The export splits on it, and the
             ' context menu replaces it with backslashes.
-            TVMain.PathSeparator = YourDir_Seperator
+            TVMain.PathSeparator = gSep
 
             FileNew()
             CheckFiles.Checked = bOptFileShow
@@ -109,46 +109,46 @@ Public Class frmYourMain
 
         mCol = New DataColumn("Index", GetType(Integer))
         mCol.AllowDBNull = False
-        YourDir_Export.Columns.Add(mCol)
+        MyExp.Columns.Add(mCol)
 
         mCol = New DataColumn("Path", GetType(String))
         mCol.AllowDBNull = False
-        YourDir_Export.Columns.Add(mCol)
+        MyExp.Columns.Add(mCol)
 
         mCol = New DataColumn("FileName", GetType(String))
         mCol.AllowDBNull = True
-        YourDir_Export.Columns.Add(mCol)
+        MyExp.Columns.Add(mCol)
 
         mCol = New DataColumn("Size", GetType(Int64))
         mCol.AllowDBNull = True
-        YourDir_Export.Columns.Add(mCol)
+        MyExp.Columns.Add(mCol)
 
         mCol = New DataColumn("Type", GetType(String))
         mCol.AllowDBNull = True
-        YourDir_Export.Columns.Add(mCol)
+        MyExp.Columns.Add(mCol)
 
         mCol = New DataColumn("LastWriteTime", GetType(String))
         mCol.AllowDBNull = True
-        YourDir_Export.Columns.Add(mCol)
+        MyExp.Columns.Add(mCol)
 
         mCol = New DataColumn("Folder", GetType(Boolean))
         mCol.AllowDBNull = True
-        YourDir_Export.Columns.Add(mCol)
-        YourDir_Dataset.Tables.Add(YourDir_Export)
+        MyExp.Columns.Add(mCol)
+        MyDS.Tables.Add(MyExp)
 
         Dim mPrimarycol(0) As DataColumn
         mCol = New DataColumn("Extension", GetType(String))
         mCol.AllowDBNull = False
         mPrimarycol(0) = mCol
-        YourDir_Primeset.Columns.Add(mCol)
+        PrimeSet.Columns.Add(mCol)
 
         ' The primary key lets Rows.Find look up a file type by extension during export.
-        YourDir_Primeset.PrimaryKey = mPrimarycol
+        PrimeSet.PrimaryKey = mPrimarycol
 
         mCol = New DataColumn("FileType", GetType(String))
         mCol.AllowDBNull = False
-        YourDir_Primeset.Columns.Add(mCol)
-        YourDir_Dataset.Tables.Add(YourDir_Primeset)
+        PrimeSet.Columns.Add(mCol)
+        MyDS.Tables.Add(PrimeSet)
     End Sub
 
     Private Sub mTreeviewPrintDoc_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles mTreeviewPrintDoc.PrintPage
@@ -168,7 +168,7 @@ Public Class frmYourMain
             printFont = New System.Drawing.Font("Microsoft Sans Serif", 8)
             ' Line step is the icon height plus 2. It spaces the heading and sets the unit the
             ' page slice is rounded to.
-            yd = YourDir_Icons.ImageSize.Height + 2
+            yd = gIcons.ImageSize.Height + 2
             y2 = mTreeviewPrintDoc.DefaultPageSettings.Margins.Top
             x2 = mTreeviewPrintDoc.DefaultPageSettings.Margins.Left
             If mTreeviewPrintDoc.DefaultPageSettings.Landscape Then
@@ -186,7 +186,7 @@ Public Class frmYourMain
             If bPrintFirstTime Then
                 iPrintPageNumber = 0
                 mTrieviewPrintStartY = 0
-                mTreeviewPrintBMP = YourDir_PrintTreeview.QueLoadTree(TVMain)
+                mTreeviewPrintBMP = gPrintTreeview.QueLoadTree(TVMain)
             End If
 
             ' Page slice height: the printable height minus the top margin and three line steps,
@@ -490,14 +490,14 @@ Public Class frmYourMain
 
         Cursor.Current = Cursors.WaitCursor
 
-        YourDir_Export.Rows.Clear()
-        YourDir_Export.AcceptChanges()
-        YourDir_Index = 0
+        MyExp.Rows.Clear()
+        MyExp.AcceptChanges()
+        MyIndex = 0
 
 
         PrimesetReadRegistry()
         ExportNode(TVMain.Nodes(0))
-        For Each drRow In YourDir_Export.Rows
+        For Each drRow In MyExp.Rows
 
             ' Starts every row at 0, so folders and unreadable files still have a numeric size.
             ' CLng in SumFileSizes relies on this.
@@ -505,7 +505,7 @@ Public Class frmYourMain
             ' Path holds the node's FullPath. Element 0 is the root text, so it is replaced by
             ' sNowFolder. For example, root, "Docs", "a.txt" gives Path "C:\Data\Docs" and
             ' FileName "a.txt" when the root is C:\Data.
-            sPathsplit = Split(drRow.Item("Path").ToString, YourDir_Seperator)
+            sPathsplit = Split(drRow.Item("Path").ToString, gSep)
             If CBool(drRow.Item("Folder")) Then
 
                 sPath = sNowFolder.TrimEnd("\"c)
@@ -537,7 +537,7 @@ Public Class frmYourMain
                     ' Matches the keys PrimesetReadRegistry stores: lower case with no leading
                     ' dot, so ".TXT" gives "txt".
                     sEXT = fin.Extension.Trim.ToLower.TrimStart("."c)
-                    Dim drP As DataRow = YourDir_Primeset.Rows.Find(sEXT)
+                    Dim drP As DataRow = PrimeSet.Rows.Find(sEXT)
                     If IsNothing(drP) Then
                         drRow.Item("Type") = "File"
                     Else
@@ -547,7 +547,7 @@ Public Class frmYourMain
                 End Try
             End If
         Next
-        YourDir_Export.AcceptChanges()
+        MyExp.AcceptChanges()
 
         ' Must run after every file row has its size.
         SumFolderSizes()
@@ -556,7 +556,7 @@ Public Class frmYourMain
             oInFile.WriteLine("""Index"",""Path"",""FileName"",""Size"",""Type"",""Modified""")
 
 
-            For Each drRow In YourDir_Export.Rows
+            For Each drRow In MyExp.Rows
                 ' Size is written unquoted as a number. The LastWriteTime column goes under the
                 ' "Modified" header.
                 oInFile.WriteLine("""" & drRow.Item("Index").ToString & """" & "," & """" & drRow.Item("Path").ToString & """" & "," & """" & drRow.Item("FileName").ToString & """" & "," & drRow.Item("Size").ToString & "," & """" & drRow.Item("Type").ToString & """" & "," & """" & drRow.Item("LastWriteTime").ToString & """")
@@ -565,9 +565,9 @@ Public Class frmYourMain
             oInFile.Close()
 
             ' The registry lookup table is rebuilt on each export and emptied again here.
-            YourDir_Export.Rows.Clear()
-            YourDir_Primeset.Rows.Clear()
-            YourDir_Dataset.AcceptChanges()
+            MyExp.Rows.Clear()
+            PrimeSet.Rows.Clear()
+            MyDS.AcceptChanges()
             Cursor.Current = Cursors.Default
 
             MsgBox("Exported to " & sFileName)
@@ -582,16 +582,16 @@ Public Class frmYourMain
     Private Sub ExportNode(ByVal n As TreeNode)
         Dim drRow As DataRow
 
-        drRow = YourDir_Export.NewRow
-        YourDir_Index += 1
-        drRow.Item("Index") = YourDir_Index
+        drRow = MyExp.NewRow
+        MyIndex += 1
+        drRow.Item("Index") = MyIndex
         drRow.Item("Path") = n.FullPath
         If n.ImageIndex = iIconFile Then
             drRow.Item("Folder") = False
         Else
             drRow.Item("Folder") = True
         End If
-        YourDir_Export.Rows.Add(drRow)
+        MyExp.Rows.Add(drRow)
 
         For Each thisNode As TreeNode In n.Nodes
             ExportNode(thisNode)
@@ -606,7 +606,7 @@ Public Class frmYourMain
         Dim sPath As String
 
         Try
-            dvExport = New DataView(YourDir_Export)
+            dvExport = New DataView(MyExp)
             dvExport.Sort = "Index"
             dvExport.RowFilter = "Folder = True"
 
@@ -639,7 +639,7 @@ Public Class frmYourMain
             End If
         Next
 
-        dvExport = New DataView(YourDir_Export)
+        dvExport = New DataView(MyExp)
         dvExport.Sort = "Index"
         ' Path = folder matches files directly inside it. The LIKE with a trailing backslash
         ' matches files in deeper subfolders, but not a sibling such as C:\Data2 when summing
@@ -721,8 +721,8 @@ Public Class frmYourMain
         bIsLoading = True
         MaxLimit()
 
-        ' PrintPage takes the line step from YourDir_Icons.
-        YourDir_Icons = Icons
+        ' PrintPage takes the line step from gIcons.
+        gIcons = Icons
         Cursor.Current = Cursors.WaitCursor
         PrintDirect(mTreeviewPrintDoc)
         bIsLoading = False
@@ -753,22 +753,22 @@ Public Class frmYourMain
             Select Case sExt
                 Case "Bmp"
 
-                    YourDir_PrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Bmp)
+                    gPrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Bmp)
                 Case "Gif"
 
-                    YourDir_PrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Gif)
+                    gPrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Gif)
 
                 Case "Jpeg"
 
-                    YourDir_PrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Jpeg)
+                    gPrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Jpeg)
 
                 Case "Tiff"
 
-                    YourDir_PrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Tiff)
+                    gPrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Tiff)
 
                 Case "Wmf"
 
-                    YourDir_PrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Wmf)
+                    gPrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Wmf)
 
                 Case Else
 
@@ -801,7 +801,7 @@ Public Class frmYourMain
         bIsLoading = True
         MaxLimit()
 
-        YourDir_Icons = Icons
+        gIcons = Icons
         Cursor.Current = Cursors.WaitCursor
         PrintToPrinter(mTreeviewPrintDoc)
         bIsLoading = False
@@ -846,13 +846,13 @@ Public Class frmYourMain
 
     Private Sub SoftAgree()
         Dim Sa As String
-        Sa = YourDir_Name & " is provided by ZenveTro Pty Ltd ‘as is’ and any express or implied warranties, including,"
+        Sa = MyName & " is provided by ZenveTro Pty Ltd ‘as is’ and any express or implied warranties, including,"
         Sa = Sa & " but not limited to, the implied warranties of merchantability, fitness for a particular purpose,"
         Sa = Sa & " or non-infringement, are disclaimed. In no event shall ZenveTro Pty Ltd be liable for any direct,"
         Sa = Sa & " indirect, incidental, special, exemplary, or consequential damages (including, but not limited to,"
         Sa = Sa & " procurement of substitute goods or services; loss of use, data, or profits; or business interruption)"
         Sa = Sa & " however caused and on any theory of liability, whether in contract, strict liability, or"
-        Sa = Sa & " tort (including negligence or otherwise) arising in any way out of the use of " & YourDir_Name
+        Sa = Sa & " tort (including negligence or otherwise) arising in any way out of the use of " & MyName
         Sa = Sa & " even if advised of the possibility of such damage."
         Sa = Sa & vbCrLf & vbCrLf & "I agree"
 
@@ -880,8 +880,8 @@ Public Class frmYourMain
             ' Mid is 1-based and the subkey name follows a backslash. "HKEY_CLASSES_ROOT" is 17
             ' long, so character 19 is the first character of the subkey name.
             iOffset = fin.Name.Length + 2
-            YourDir_Primeset.Rows.Clear()
-            YourDir_Primeset.AcceptChanges()
+            PrimeSet.Rows.Clear()
+            PrimeSet.AcceptChanges()
 
             Dim sSubname As String
             Dim fin1 As Microsoft.Win32.RegistryKey
@@ -927,7 +927,7 @@ Public Class frmYourMain
                             sTemp = sConTent
                         End If
 
-                        drRow = YourDir_Primeset.NewRow
+                        drRow = PrimeSet.NewRow
 
                         drRow.Item("Extension") = sSub
                         Select Case sTemp.Length
@@ -940,12 +940,12 @@ Public Class frmYourMain
                                 drRow.Item("FileType") = Mid(sTemp, 1, 1).ToUpper & Mid(sTemp, 2).ToLower
                         End Select
 
-                        YourDir_Primeset.Rows.Add(drRow)
+                        PrimeSet.Rows.Add(drRow)
 
                     End If
                 End If
             Next
-            YourDir_Primeset.AcceptChanges()
+            PrimeSet.AcceptChanges()
         Catch ex As Exception
 
         End Try
@@ -967,7 +967,7 @@ Public Class frmYourMain
 
 
         ' "g" is the culture's short date and time.
-        PrintHeading = YourDir_Name & " " & Format(Now, "g")
+        PrintHeading = MyName & " " & Format(Now, "g")
 
     End Function
     ''' <summary>
@@ -1123,7 +1123,7 @@ Public Class frmYourMain
                 ' Turns the node path into a file system path. A root text ending in a backslash
                 ' (such as a drive root) would give a doubled backslash, which the second Replace
                 ' collapses.
-                sSelectedPath = (TNx.FullPath.ToString).Replace(YourDir_Seperator, "\").Replace("\\", "\")
+                sSelectedPath = (TNx.FullPath.ToString).Replace(gSep, "\").Replace("\\", "\")
 
             Catch ex As Exception
 
@@ -1158,7 +1158,7 @@ Public Class frmYourMain
             ' A file zoom makes the file's parent folder the new root.
             Dim TNx As TreeNode = TVMain.SelectedNode.Parent
 
-            sSelectedPath = (TNx.FullPath.ToString).Replace(YourDir_Seperator, "\").Replace("\\", "\")
+            sSelectedPath = (TNx.FullPath.ToString).Replace(gSep, "\").Replace("\\", "\")
             If sSelectedPath <> sNowFolder Then
                 If MsgBox("Change root folder from " & vbNewLine & sNowFolder & vbNewLine & "To" & vbNewLine & _
                           sSelectedPath, MsgBoxStyle.YesNo) <> MsgBoxResult.Yes Then Exit Sub
@@ -1176,7 +1176,7 @@ Public Class frmYourMain
         Try
             Dim TNx As TreeNode = TVMain.SelectedNode.Parent
 
-            sSelectedPath = (TNx.FullPath.ToString).Replace(YourDir_Seperator, "\").Replace("\\", "\")
+            sSelectedPath = (TNx.FullPath.ToString).Replace(gSep, "\").Replace("\\", "\")
 
             Process.Start("explorer.exe", sSelectedPath)
         Catch ex As Exception
