@@ -230,8 +230,8 @@ Module ModMain
         s &= " even if advised of the possibility of such damage."
         s &= vbCrLf & vbCrLf & "I agree"
         If MessageBox.Show(s, "Software License Agreement", MessageBoxButtons.YesNo, MessageBoxIcon.Warning) <> DialogResult.Yes Then
-            ' End stops the process at once; a No answer never returns to the caller.
-            Application.Exit()
+            ' End stops the process at once; a No answer never returns to the caller and
+            ' raises no Closing event, so no data file is written.
             End
         End If
         Exit Sub

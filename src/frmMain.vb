@@ -352,7 +352,6 @@ Public Class frmMain
 
         Finally
             'only way to guarantee exit gracefully'
-            Application.Exit()
             End 'VB6 method
         End Try
         Application.Exit()
@@ -392,7 +391,8 @@ Public Class frmMain
 
         mDirAdjustIcons(Me.TVMain.Nodes(0))
 
-        If mCount > mMaxFileNumber Then
+        ' mCount reaches the limit only when an item was left out.
+        If mCount >= mMaxFileNumber Then
             MsgNotify("Number of items exceeds the system limit of " & _
              mMaxFileNumber & " only the first " & mMaxFileNumber & " items will be displayed. Please refine your path selection for more details.")
         End If
