@@ -70,8 +70,18 @@ Public Module Ui
         If failure IsNot Nothing Then System.Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(failure).Throw()
     End Sub
 
-    ''' <summary>Shows a form as Application.Run does, which raises its Load event.</summary>
+    ''' <summary>
+    ''' Shows a form as Application.Run does, which raises its Load event. Each window is a program
+    ''' of its own, whose start finds the export tables without columns, so they are emptied first.
+    ''' </summary>
     Public Function Shown(Of T As Form)(form As T) As T
+        MyDS.Tables.Clear()
+        MyExp.Rows.Clear()
+        MyExp.Columns.Clear()
+        PrimeSet.Rows.Clear()
+        PrimeSet.PrimaryKey = Nothing
+        PrimeSet.Columns.Clear()
+        onceOnly = False
         form.Show()
         Application.DoEvents()
         Return form
@@ -101,7 +111,7 @@ Public Module Ui
     ''' A dialog step for the folder dialog: opens its tree from My Computer down to the folder,
     ''' selects it, then OK.
     ''' </summary>
-    Public Function PickFolder(folder As String) As Action(Of Form)
+    Public Function PickFolder(folder As String, Optional beforeOk As Action = Nothing) As Action(Of Form)
         Return Sub(f)
                    Dim tree As TreeView = Find(Of TreeView)(f)
                    Dim nodes As TreeNodeCollection = tree.Nodes
@@ -111,6 +121,7 @@ Public Module Ui
                            Dim real As String = CStr(Member(n, "realPath"))
                            If real = folder Then
                                tree.SelectedNode = n
+                               If beforeOk IsNot Nothing Then beforeOk()
                                Find(Of Button)(f, "OK").PerformClick()
                                Return
                            End If

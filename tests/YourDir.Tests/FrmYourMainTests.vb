@@ -1,0 +1,105 @@
+Imports System.IO
+
+Public Class FrmYourMainTests
+
+    ''' <summary>Shows frmYourMain as its program starts it, answering the dialogs with the steps.</summary>
+    Friend Shared Sub WithYourMain(body As Action(Of frmYourMain, Dialogs), ParamArray steps() As Action(Of Form))
+        OnUiThread(
+            Sub()
+                Using d As New Dialogs(steps)
+                    Dim form As frmYourMain = Shown(New frmYourMain)
+                    Try
+                        body(form, d)
+                        Assert.Empty(d.Unexpected)
+                        Assert.Equal(0, d.Left)
+                    Finally
+                        Leave(form)
+                    End Try
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Y1_StartShowsThePlaceholderTreeAndDefaults()
+        WithYourMain(
+            Sub(form, d)
+                Assert.Equal("Please click on a disk button to create folder tree", form.TVMain.Nodes(0).Text)
+                Assert.Equal("1000", form.TextBoxLimit.Text)
+                Assert.Equal("10", form.TextBoxLevels.Text)
+                Assert.False(form.CheckFiles.Checked)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Y2_NewFolderJoinsTheUsedFoldersOnceAndBuildsItsTree()
+        Dim root As String = MakeFolder("y2", "a/one.txt", "b/")
+        WithYourMain(
+            Sub(form, d)
+                form.bDisk.PerformClick()
+                form.bDisk.PerformClick()
+                Assert.Equal({root}, form.ComboPaths.Items.Cast(Of String)())
+                Assert.Equal(root, form.TVMain.Nodes(0).Text)
+                Assert.Equal({"a", "b"}, FrmMainTests.Paths(form.TVMain))
+                Assert.Equal("Your Directory Tree Structure 3 Items Found", form.Text)
+            End Sub, PickFolder(root), PickFolder(root))
+    End Sub
+
+    <Fact>
+    Public Sub Y2_AFolderThatCannotBeAccessedLeavesTheTree()
+        Dim gone As String = MakeFolder("y2gone")
+        WithYourMain(
+            Sub(form, d)
+                form.bDisk.PerformClick()
+                Assert.Equal(gone & " can't be accessed", d.Messages.Single())
+                Assert.Empty(form.ComboPaths.Items)
+                Assert.Equal("Please click on a disk button to create folder tree", form.TVMain.Nodes(0).Text)
+            End Sub, PickFolder(gone, Sub() Directory.Delete(gone)), Press("OK"))
+    End Sub
+
+    <Fact>
+    Public Sub Y3_RefreshRebuildsTheCurrentFolder()
+        Dim root As String = MakeFolder("y3", "a/")
+        WithYourMain(
+            Sub(form, d)
+                form.bDisk.PerformClick()
+                Directory.CreateDirectory(Path.Combine(root, "new"))
+                form.bRefresh.PerformClick()
+                Assert.Equal({"a", "new"}, FrmMainTests.Paths(form.TVMain))
+            End Sub, PickFolder(root))
+    End Sub
+
+    <Fact>
+    Public Sub Y4_ChoosingAnotherUsedFolderRebuildsItsTree()
+        Dim first As String = MakeFolder("y4first", "one/")
+        Dim second As String = MakeFolder("y4second", "two/")
+        WithYourMain(
+            Sub(form, d)
+                form.bDisk.PerformClick()
+                form.bDisk.PerformClick()
+                form.ComboPaths.SelectedItem = first
+                Assert.Equal(first, form.TVMain.Nodes(0).Text)
+                Assert.Equal({"one"}, FrmMainTests.Paths(form.TVMain))
+            End Sub, PickFolder(first), PickFolder(second))
+    End Sub
+
+    <Fact>
+    Public Sub Y5_ShowFilesRebuildsAtOnce()
+        Dim root As String = MakeFolder("y5", "a/one.txt")
+        WithYourMain(
+            Sub(form, d)
+                form.bDisk.PerformClick()
+                form.CheckFiles.Checked = True
+                Assert.Equal({"a", "a/one.txt"}, FrmMainTests.Paths(form.TVMain))
+            End Sub, PickFolder(root))
+    End Sub
+
+    <Fact>
+    Public Sub Y12_LeavingTheLimitBoxResetsANonPositiveNumber()
+        WithYourMain(
+            Sub(form, d)
+                form.TextBoxLimit.Text = "-5"
+                Invoke(form.TextBoxLimit, "OnLostFocus", EventArgs.Empty)
+                Assert.Equal("1000", form.TextBoxLimit.Text)
+            End Sub)
+    End Sub
+End Class
