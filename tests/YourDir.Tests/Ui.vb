@@ -39,10 +39,17 @@ Public Module Ui
         Return root
     End Function
 
+    ''' <summary>
+    ''' A field of the object, private ones of its base classes included, or a property (the form's
+    ''' WithEvents fields are properties).
+    ''' </summary>
     Public Function Member(target As Object, name As String) As Object
-        Dim f As FieldInfo = target.GetType().GetField(name, AllMembers)
-        If f IsNot Nothing Then Return f.GetValue(target)
-        Return target.GetType().GetProperty(name, AllMembers).GetValue(target)
+        Dim t As Type = target.GetType()
+        Do Until t Is Nothing OrElse t.GetField(name, AllMembers) IsNot Nothing
+            t = t.BaseType
+        Loop
+        If t Is Nothing Then Return target.GetType().GetProperty(name, AllMembers).GetValue(target)
+        Return t.GetField(name, AllMembers).GetValue(target)
     End Function
 
     Public Function Invoke(target As Object, name As String, ParamArray args() As Object) As Object
@@ -143,6 +150,17 @@ Public Module Ui
                End Sub
     End Function
 
+    ''' <summary>A dialog step: lets the form work until the condition holds (30 s at most), then closes it.</summary>
+    Public Function CloseWhen(condition As Func(Of Boolean)) As Action(Of Form)
+        Return Sub(f)
+                   Dim waited As Stopwatch = Stopwatch.StartNew()
+                   Do Until condition() OrElse waited.ElapsedMilliseconds > 30000
+                       Application.DoEvents()
+                   Loop
+                   f.Close()
+               End Sub
+    End Function
+
     ''' <summary>
     ''' Answers the forms that open while it lives, one step each in order, and keeps the text of
     ''' every message box. A form beyond the steps is recorded and closed.
@@ -176,6 +194,8 @@ Public Module Ui
             For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
                 ' The program's own windows are not dialogs.
                 If f.GetType().Assembly Is GetType(frmMain).Assembly Then Continue For
+                ' Nor is the status window that shows while pages are made.
+                If f.GetType().DeclaringType Is GetType(PrintControllerWithStatusDialog) Then Continue For
                 If f.Visible AndAlso Not mSeen.Contains(f) Then
                     mSeen.Add(f)
                     Dim text As String = f.Text
