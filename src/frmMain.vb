@@ -680,8 +680,9 @@ Public Class frmMain
 
     End Sub
     ''' <summary>
-    ''' Adds the sizes of all file rows whose Path starts with sPath, so a folder total includes its
-    ''' subfolders. It relies on file rows already holding their containing folder in Path.
+    ''' Adds the sizes of all file rows whose Path is sPath or a subfolder of it, so a folder total
+    ''' includes its subfolders but not a sibling whose name starts the same. It relies on file rows
+    ''' already holding their containing folder in Path.
     ''' </summary>
     Private Function SumFileSizes(ByVal sPath As String) As Long
 
@@ -706,7 +707,7 @@ Public Class frmMain
 
         mV = New DataView(MyExp)
         mV.Sort = "Index"
-        mV.RowFilter = "Folder = False AND Path Like '" & mPattern & "*'"
+        mV.RowFilter = "Folder = False AND (Path = '" & sPath.Replace("'", "''") & "' OR Path Like '" & mPattern & "\*')"
         mSize = 0
         For i = 0 To mV.Count - 1
             mSize += mV.Item(i)("Size")
