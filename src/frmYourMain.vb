@@ -321,7 +321,7 @@ Public Class frmYourMain
         ' unreadable, or cut off by the limits. File nodes are left as they are.
         mDirAdjustIcons(TVMain.Nodes(0))
 
-        If mCount > mMaxFileNumber Then
+        If mCount >= mMaxFileNumber Then
             MsgBox("Number of items exceeds the system limit of " & mMaxFileNumber & " only the first " & mMaxFileNumber & " items will be displayed. Please refine your path selection for more details.")
         End If
 
@@ -330,7 +330,7 @@ Public Class frmYourMain
 
     Private Sub mDirTree(ByVal dir As String, ByVal parentNode As TreeNode)
 
-        ' Every visited item is counted before the check, so mCount passes the limit when items
+        ' Every visited item is counted before the check, so mCount reaches the limit when items
         ' were dropped. DirTree reports the overflow from that. With the default 1000, counting
         ' starts at 1 for the root and stops adding at 1000.
         mCount = mCount + 1
@@ -1146,7 +1146,7 @@ Public Class frmYourMain
     Private Sub ContextMenuTVMainFolderOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ContextMenuTVMainFolderOpen.Click
         Try
 
-            Process.Start("explorer.exe", sSelectedPath)
+            Process.Start("explorer.exe", """" & sSelectedPath & """")
         Catch ex As Exception
             MsgBox("Fail to launch explorer error: " & ex.Message)
         End Try
@@ -1178,7 +1178,7 @@ Public Class frmYourMain
 
             sSelectedPath = (TNx.FullPath.ToString).Replace(gSep, "\").Replace("\\", "\")
 
-            Process.Start("explorer.exe", sSelectedPath)
+            Process.Start("explorer.exe", """" & sSelectedPath & """")
         Catch ex As Exception
             MsgBox("Fail to launch explorer error: " & ex.Message)
         End Try
