@@ -94,6 +94,19 @@ Public Class FrmYourMainTests
     End Sub
 
     <Fact>
+    Public Sub Y2_LimitCutsTheTreeAndSaysSo()
+        Dim root As String = MakeFolder("ylimit", "f1.txt", "f2.txt", "f3.txt", "f4.txt", "f5.txt")
+        WithYourMain(
+            Sub(form, d)
+                form.CheckFiles.Checked = True
+                form.TextBoxLimit.Text = "4"
+                form.bDisk.PerformClick()
+                Assert.Equal(2, form.TVMain.Nodes(0).Nodes.Count)
+                Assert.StartsWith("Number of items exceeds the system limit of 4", d.Messages.Single())
+            End Sub, PickFolder(root), Press("OK"))
+    End Sub
+
+    <Fact>
     Public Sub Y12_LeavingTheLimitBoxResetsANonPositiveNumber()
         WithYourMain(
             Sub(form, d)

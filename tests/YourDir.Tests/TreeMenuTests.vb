@@ -1,0 +1,79 @@
+Imports System.IO
+
+''' <summary>frmYourMain's tree menu (Y11), opened on the selected node as a right click opens it.</summary>
+Public Class TreeMenuTests
+
+    Private Shared Sub OpenMenu(form As frmYourMain, Optional nodePath As String = Nothing)
+        If nodePath IsNot Nothing Then
+            form.TVMain.SelectedNode = form.TVMain.Nodes(0).Nodes.Cast(Of TreeNode)().
+                SelectMany(Function(n) {n}.Concat(n.Nodes.Cast(Of TreeNode)())).
+                Single(Function(n) n.FullPath.EndsWith(gSep & nodePath.Replace("/", gSep)))
+        End If
+        form.ContextMenuTVMain.Show(form.TVMain, New Point(5, 5))
+        form.ContextMenuTVMain.Close()
+    End Sub
+
+    <Fact>
+    Public Sub Y11_MenuIsOffBeforeAFolderIsLoaded()
+        FrmYourMainTests.WithYourMain(
+            Sub(form, d)
+                OpenMenu(form)
+                Assert.False(form.ContextMenuTVMainFolder.Enabled)
+                Assert.False(form.ContextMenuTVMainFileOPenFolder.Enabled)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Y11_FolderZoomAsksThenMakesTheFolderTheRoot()
+        Dim root As String = MakeFolder("zoom", "a/b/")
+        FrmYourMainTests.WithYourMain(
+            Sub(form, d)
+                form.bDisk.PerformClick()
+                OpenMenu(form, "a")
+                Assert.True(form.ContextMenuTVMainFolder.Enabled)
+                Assert.False(form.ContextMenuTVMainFileOPenFolder.Enabled)
+                form.ContextMenuTVMainFolderZoom.PerformClick()
+                Assert.Equal(root, form.TVMain.Nodes(0).Text)
+                form.ContextMenuTVMainFolderZoom.PerformClick()
+                Assert.Equal(root & "\a", form.TVMain.Nodes(0).Text)
+                Assert.Equal({"b"}, FrmMainTests.Paths(form.TVMain))
+            End Sub, PickFolder(root), Press("No"), Press("Yes"))
+    End Sub
+
+    <Fact>
+    Public Sub Y11_FileZoomAsksThenMakesTheFilesFolderTheRoot()
+        Dim root As String = MakeFolder("filezoom", "a/one.txt")
+        FrmYourMainTests.WithYourMain(
+            Sub(form, d)
+                form.CheckFiles.Checked = True
+                form.bDisk.PerformClick()
+                OpenMenu(form, "a/one.txt")
+                Assert.False(form.ContextMenuTVMainFolder.Enabled)
+                Assert.True(form.ContextMenuTVMainFileOPenFolder.Enabled)
+                form.ContextMenuTVMainFileZoom.PerformClick()
+                Assert.Equal(root, form.TVMain.Nodes(0).Text)
+                form.ContextMenuTVMainFileZoom.PerformClick()
+                Assert.Equal(root & "\a", form.TVMain.Nodes(0).Text)
+                Assert.Equal({"one.txt"}, FrmMainTests.Paths(form.TVMain))
+            End Sub, PickFolder(root), Press("No"), Press("Yes"))
+    End Sub
+
+    <Fact>
+    Public Sub Y11_OpenExplorerOpensTheSelectedFolder()
+        Dim root As String = MakeFolder("explorer", "a/b/")
+        Dim log As String = Path.Combine(Workspace, "explorer.log")
+        File.Delete(log)
+        Environment.SetEnvironmentVariable("YOURDIR_EXPLORER_LOG", log)
+        FrmYourMainTests.WithYourMain(
+            Sub(form, d)
+                form.bDisk.PerformClick()
+                OpenMenu(form, "a/b")
+                form.ContextMenuTVMainFolderOpen.PerformClick()
+            End Sub, PickFolder(root))
+        Dim waited As Stopwatch = Stopwatch.StartNew()
+        Do Until File.Exists(log) OrElse waited.ElapsedMilliseconds > 10000
+            Threading.Thread.Sleep(100)
+        Loop
+        Assert.Equal("exists " & root & "/a/b", File.ReadAllText(log).Trim())
+    End Sub
+End Class
