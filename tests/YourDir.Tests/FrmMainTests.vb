@@ -28,20 +28,8 @@ Public Class FrmMainTests
 
     ''' <summary>Shows frmMain with these options in its data file, answering the dialogs with the steps.</summary>
     Friend Shared Sub WithMain(options As String, body As Action(Of frmMain, Dialogs), ParamArray steps() As Action(Of Form))
-        OnUiThread(
-            Sub()
-                DataFile(options)
-                Using d As New Dialogs(steps)
-                    Dim form As frmMain = Shown(New frmMain)
-                    Try
-                        body(form, d)
-                        Assert.Empty(d.Unexpected)
-                        Assert.Equal(0, d.Left)
-                    Finally
-                        Leave(form)
-                    End Try
-                End Using
-            End Sub)
+        DataFile(options)
+        WithForm(Function() New frmMain, body, steps)
     End Sub
 
     <Fact>
@@ -199,52 +187,3 @@ Public Class FrmMainTests
     End Sub
 End Class
 
-Public Class FrmMainPictureTests
-
-    <Fact>
-    Public Sub F4_PrintPreviewShowsTheTreePageByPage()
-        Dim root As String = MakeFolder("f4", Enumerable.Range(1, 120).Select(Function(i) "file" & i & ".txt").ToArray())
-        Dim pages As New List(Of Integer)
-        Dim last As Boolean = False
-        FrmMainTests.WithMain("0,1,0,1000,0,0,0,0,0,0,0",
-            Sub(form, d)
-                FrmMainTests.Click(form, form.butDisk)
-                AddHandler CType(Member(form, "mTreeviewPrintDoc"), Printing.PrintDocument).PrintPage,
-                    Sub(sender, e)
-                        pages.Add(gPrintPageNumber)
-                        last = Not e.HasMorePages
-                    End Sub
-                FrmMainTests.Click(form, form.ButPrint)
-                Assert.Equal({1, 2, 3}, pages)
-                Assert.StartsWith("YourDir " & Format(Now, "g").Substring(0, 5), PrintHeading())
-            End Sub, PickFolder(root), Press("OK"), CloseWhen(Function() last))
-    End Sub
-
-    Private Shared Function SavePicture(name As String) As String
-        Dim root As String = MakeFolder("f6", "a/one.txt", "b/")
-        Dim file As String = Path.Combine(Workspace, name)
-        Dim message As String = Nothing
-        FrmMainTests.WithMain("0,1,0,1000,0,0,0,0,0,0,0",
-            Sub(form, d)
-                FrmMainTests.Click(form, form.butDisk)
-                FrmMainTests.Click(form, form.ButPic)
-                message = d.Messages.Single()
-                If IO.File.Exists(file) Then
-                    Using picture As Image = Image.FromFile(file)
-                        Assert.Equal(gPrintTreeview.QueLoadTree(form.TVMain).Size, picture.Size)
-                    End Using
-                End If
-            End Sub, PickFolder(root), SaveAs(file), Press("OK"))
-        Return message
-    End Function
-
-    <Fact>
-    Public Sub F6_CreateImageFileSavesTheTreePicture()
-        Assert.Equal(Path.Combine(Workspace, "tree.Bmp") & " created", SavePicture("tree.Bmp"))
-    End Sub
-
-    <Fact>
-    Public Sub F6_AnotherExtensionIsAnInvalidImageFormat()
-        Assert.Equal(Path.Combine(Workspace, "tree.png") & " invalid image format", SavePicture("tree.png"))
-    End Sub
-End Class

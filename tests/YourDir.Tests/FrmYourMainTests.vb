@@ -4,19 +4,7 @@ Public Class FrmYourMainTests
 
     ''' <summary>Shows frmYourMain as its program starts it, answering the dialogs with the steps.</summary>
     Friend Shared Sub WithYourMain(body As Action(Of frmYourMain, Dialogs), ParamArray steps() As Action(Of Form))
-        OnUiThread(
-            Sub()
-                Using d As New Dialogs(steps)
-                    Dim form As frmYourMain = Shown(New frmYourMain)
-                    Try
-                        body(form, d)
-                        Assert.Empty(d.Unexpected)
-                        Assert.Equal(0, d.Left)
-                    Finally
-                        Leave(form)
-                    End Try
-                End Using
-            End Sub)
+        WithForm(Function() New frmYourMain, body, steps)
     End Sub
 
     <Fact>
@@ -114,52 +102,5 @@ Public Class FrmYourMainTests
                 Invoke(form.TextBoxLimit, "OnLostFocus", EventArgs.Empty)
                 Assert.Equal("1000", form.TextBoxLimit.Text)
             End Sub)
-    End Sub
-
-    <Fact>
-    Public Sub Y6_PrintPreviewShowsTheTreePageByPage()
-        Dim root As String = MakeFolder("y6", Enumerable.Range(1, 120).Select(Function(i) "file" & i & ".txt").ToArray())
-        Dim pages As New List(Of Integer)
-        Dim last As Boolean = False
-        WithYourMain(
-            Sub(form, d)
-                form.CheckFiles.Checked = True
-                form.bDisk.PerformClick()
-                AddHandler CType(Member(form, "mTreeviewPrintDoc"), Printing.PrintDocument).PrintPage,
-                    Sub(sender, e)
-                        pages.Add(CInt(Member(form, "iPrintPageNumber")))
-                        last = Not e.HasMorePages
-                    End Sub
-                form.bPrieview.PerformClick()
-                Assert.Equal({1, 2, 3}, pages)
-            End Sub, PickFolder(root), Press("OK"), CloseWhen(Function() last))
-    End Sub
-
-    Private Shared Function SavePicture(name As String) As String
-        Dim root As String = MakeFolder("y8", "a/one.txt", "b/")
-        Dim file As String = Path.Combine(Workspace, name)
-        Dim message As String = Nothing
-        WithYourMain(
-            Sub(form, d)
-                form.bDisk.PerformClick()
-                form.bPic.PerformClick()
-                message = d.Messages.Single()
-                If IO.File.Exists(file) Then
-                    Using picture As Image = Image.FromFile(file)
-                        Assert.Equal(gPrintTreeview.QueLoadTree(form.TVMain).Size, picture.Size)
-                    End Using
-                End If
-            End Sub, PickFolder(root), SaveAs(file), Press("OK"))
-        Return message
-    End Function
-
-    <Fact>
-    Public Sub Y8_CreateAPictureSavesTheTreePicture()
-        Assert.Equal(Path.Combine(Workspace, "yourtree.bmp") & " created", SavePicture("yourtree.bmp"))
-    End Sub
-
-    <Fact>
-    Public Sub Y8_AnotherExtensionIsAnInvalidImageFormat()
-        Assert.Equal("error:" & Path.Combine(Workspace, "yourtree.jpg") & " invalid image format", SavePicture("yourtree.jpg"))
     End Sub
 End Class

@@ -23,39 +23,37 @@ Public Class TreeMenuTests
             End Sub)
     End Sub
 
-    <Fact>
-    Public Sub Y11_FolderZoomAsksThenMakesTheFolderTheRoot()
-        Dim root As String = MakeFolder("zoom", "a/b/")
+    ''' <summary>
+    ''' Makes folder "zoom" with the entry under its folder "a", opens the menu on the node (the folder
+    ''' "a", or the file, shown with the files), checks that only its submenu is on, then zooms twice:
+    ''' answered No the root stays, answered Yes "a" becomes the root.
+    ''' </summary>
+    Private Shared Sub ZoomAsksThenMakesFolderATheRoot(entry As String, nodePath As String, zoom As Func(Of frmYourMain, ToolStripMenuItem))
+        Dim root As String = MakeFolder("zoom", entry)
+        Dim isFile As Boolean = nodePath <> "a"
         FrmYourMainTests.WithYourMain(
             Sub(form, d)
+                form.CheckFiles.Checked = isFile
                 form.bDisk.PerformClick()
-                OpenMenu(form, "a")
-                Assert.True(form.ContextMenuTVMainFolder.Enabled)
-                Assert.False(form.ContextMenuTVMainFileOPenFolder.Enabled)
-                form.ContextMenuTVMainFolderZoom.PerformClick()
+                OpenMenu(form, nodePath)
+                Assert.Equal(Not isFile, form.ContextMenuTVMainFolder.Enabled)
+                Assert.Equal(isFile, form.ContextMenuTVMainFileOPenFolder.Enabled)
+                zoom(form).PerformClick()
                 Assert.Equal(root, form.TVMain.Nodes(0).Text)
-                form.ContextMenuTVMainFolderZoom.PerformClick()
+                zoom(form).PerformClick()
                 Assert.Equal(root & "\a", form.TVMain.Nodes(0).Text)
-                Assert.Equal({"b"}, FrmMainTests.Paths(form.TVMain))
+                Assert.Equal({entry.Substring(2).TrimEnd("/"c)}, FrmMainTests.Paths(form.TVMain))
             End Sub, PickFolder(root), Press("No"), Press("Yes"))
     End Sub
 
     <Fact>
+    Public Sub Y11_FolderZoomAsksThenMakesTheFolderTheRoot()
+        ZoomAsksThenMakesFolderATheRoot("a/b/", "a", Function(form) form.ContextMenuTVMainFolderZoom)
+    End Sub
+
+    <Fact>
     Public Sub Y11_FileZoomAsksThenMakesTheFilesFolderTheRoot()
-        Dim root As String = MakeFolder("filezoom", "a/one.txt")
-        FrmYourMainTests.WithYourMain(
-            Sub(form, d)
-                form.CheckFiles.Checked = True
-                form.bDisk.PerformClick()
-                OpenMenu(form, "a/one.txt")
-                Assert.False(form.ContextMenuTVMainFolder.Enabled)
-                Assert.True(form.ContextMenuTVMainFileOPenFolder.Enabled)
-                form.ContextMenuTVMainFileZoom.PerformClick()
-                Assert.Equal(root, form.TVMain.Nodes(0).Text)
-                form.ContextMenuTVMainFileZoom.PerformClick()
-                Assert.Equal(root & "\a", form.TVMain.Nodes(0).Text)
-                Assert.Equal({"one.txt"}, FrmMainTests.Paths(form.TVMain))
-            End Sub, PickFolder(root), Press("No"), Press("Yes"))
+        ZoomAsksThenMakesFolderATheRoot("a/one.txt", "a/one.txt", Function(form) form.ContextMenuTVMainFileZoom)
     End Sub
 
     <Fact>

@@ -94,6 +94,23 @@ Public Module Ui
         Return form
     End Function
 
+    ''' <summary>Shows a window as its program starts it and runs the body, answering the dialogs with the steps.</summary>
+    Public Sub WithForm(Of T As Form)(makeForm As Func(Of T), body As Action(Of T, Dialogs), steps() As Action(Of Form))
+        OnUiThread(
+            Sub()
+                Using d As New Dialogs(steps)
+                    Dim form As T = Shown(makeForm())
+                    Try
+                        body(form, d)
+                        Assert.Empty(d.Unexpected)
+                        Assert.Equal(0, d.Left)
+                    Finally
+                        Leave(form)
+                    End Try
+                End Using
+            End Sub)
+    End Sub
+
     ''' <summary>Leaves a form without its Closing event, which ends the process with End.</summary>
     Public Sub Leave(form As Form)
         form.Hide()
