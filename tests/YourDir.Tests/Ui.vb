@@ -216,8 +216,10 @@ Public Module Ui
                 If f.Visible AndAlso Not mSeen.Contains(f) Then
                     mSeen.Add(f)
                     Dim text As String = f.Text
-                    If f.GetType().Name = "MessageBoxForm" Then text = CStr(Member(f, "msgbox_text"))
-                    If f.GetType().Name = "MessageBoxForm" Then Messages.Add(text)
+                    If f.GetType().Name = "MessageBoxForm" Then
+                        text = CStr(Member(f, "msgbox_text"))
+                        Messages.Add(text)
+                    End If
                     If mSteps.Count = 0 Then
                         Unexpected.Add(text)
                         f.Close()
