@@ -135,7 +135,10 @@ Module ModMain
                 .AutoScale = True
                 .ShowInTaskbar = False
                 .WindowState = System.Windows.Forms.FormWindowState.Maximized
+                ' Mono's preview leaves its own controller on the document, so a later Print would only preview.
+                Dim printController As System.Drawing.Printing.PrintController = xDoc.PrintController
                 .ShowDialog()
+                xDoc.PrintController = printController
             End With
             ' The document is disposed after the preview closes, so the caller must not reuse
             ' it; on cancel it is left undisposed.

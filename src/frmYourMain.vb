@@ -1025,7 +1025,10 @@ Public Class frmYourMain
             dd.ShowInTaskbar = False
 
             dd.WindowState = Windows.Forms.FormWindowState.Maximized
+            ' Mono's preview leaves its own controller on the document, so a later Print would only preview.
+            Dim printController As PrintController = xDoc.PrintController
             dd.ShowDialog()
+            xDoc.PrintController = printController
 
             ' Disposes the preview objects after the preview closes.
             xDoc.Dispose()

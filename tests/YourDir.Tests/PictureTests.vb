@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>Print preview (F4, Y6; Print takes the same path) and Create image file (F6, Y8) in both windows.</summary>
+''' <summary>Print preview (F4, Y6), Print (F5, Y7) and Create image file (F6, Y8) in both windows.</summary>
 Public Class PictureTests
 
     ''' <summary>The page numbers the program counts as it makes each page, and whether the last one came.</summary>
@@ -48,6 +48,49 @@ Public Class PictureTests
                 form.bPrieview.PerformClick()
             End Sub, PickFolder(root), Press("OK"), CloseWhen(Function() log.Done))
         Assert.Equal({1, 2, 3}, log.Numbers)
+    End Sub
+
+    ''' <summary>Where the queue that stubs/printer.sh makes writes each printed job.</summary>
+    Private Const PrintedFile As String = "/tmp/YourDir-printed.ps"
+
+    ''' <summary>Waits (30 s at most) for the printer to write a job after the time.</summary>
+    Private Shared Function PrintedSince(time As Date) As Boolean
+        Dim waited As Stopwatch = Stopwatch.StartNew()
+        Do Until File.Exists(PrintedFile) AndAlso File.GetLastWriteTime(PrintedFile) > time
+            If waited.ElapsedMilliseconds > 30000 Then Return False
+            Threading.Thread.Sleep(200)
+        Loop
+        Return True
+    End Function
+
+    <Fact>
+    Public Sub F5_PrintAfterAPreviewReachesThePrinter()
+        Dim log As New PageLog
+        Dim printing As Date
+        FrmMainTests.WithMain("0,1,0,1000,0,0,0,0,0,0,0",
+            Sub(form, d)
+                FrmMainTests.Click(form, form.butDisk)
+                log.Watch(form, Function() gPrintPageNumber)
+                FrmMainTests.Click(form, form.ButPrint)
+                printing = Now
+                FrmMainTests.Click(form, form.butDirectPrint)
+            End Sub, PickFolder(MakeFolder("printed", "a.txt")), Press("OK"), CloseWhen(Function() log.Done), Press("OK"))
+        Assert.True(PrintedSince(printing))
+    End Sub
+
+    <Fact>
+    Public Sub Y7_PrintAfterAPreviewReachesThePrinter()
+        Dim log As New PageLog
+        Dim printing As Date
+        FrmYourMainTests.WithYourMain(
+            Sub(form, d)
+                form.bDisk.PerformClick()
+                log.Watch(form, Function() CInt(Member(form, "iPrintPageNumber")))
+                form.bPrieview.PerformClick()
+                printing = Now
+                form.bPrint.PerformClick()
+            End Sub, PickFolder(MakeFolder("printed", "a.txt")), Press("OK"), CloseWhen(Function() log.Done), Press("OK"))
+        Assert.True(PrintedSince(printing))
     End Sub
 
     ''' <summary>
