@@ -77,6 +77,7 @@ Public Class frmYourMain
 
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
+            SoftAgree()
             aaaStart()
             TextBoxLimit.Text = mMaxFileNumber.ToString
 

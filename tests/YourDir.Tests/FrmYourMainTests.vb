@@ -2,9 +2,31 @@ Imports System.IO
 
 Public Class FrmYourMainTests
 
-    ''' <summary>Shows frmYourMain as its program starts it, answering the dialogs with the steps.</summary>
+    ''' <summary>The second program, which `dotnet build src -c YourMain` builds, from the test's folder.</summary>
+    Private Const YourMainProgram As String = "../../../../../src/bin/YourMain/net48/YourDir.exe"
+
+    ''' <summary>
+    ''' Shows frmYourMain as its program starts it, answering its licence agreement Yes and then
+    ''' the dialogs with the steps; the body sees only the messages after the agreement.
+    ''' </summary>
     Friend Shared Sub WithYourMain(body As Action(Of frmYourMain, Dialogs), ParamArray steps() As Action(Of Form))
-        WithForm(Function() New frmYourMain, body, steps)
+        WithForm(Function() New frmYourMain,
+            Sub(form, d)
+                Assert.StartsWith(MyName & " is provided", d.Messages(0))
+                d.Messages.RemoveAt(0)
+                body(form, d)
+            End Sub, {Press("Yes")}.Concat(steps).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub Y1_NoToTheLicenceEndsTheProgramWithNothingWritten()
+        Dim folder As String = MakeFolder("y1")
+        Dim window As String = Nothing
+        Using program As Process = StartProgram(folder, "Software License Agreement", window, YourMainProgram)
+            Xdotool("windowfocus " & window & " key Tab space")
+            Assert.True(Ended(program, window))
+        End Using
+        Assert.Empty(Directory.GetFileSystemEntries(folder))
     End Sub
 
     <Fact>
