@@ -140,8 +140,8 @@ Module ModMain
                 .ShowDialog()
                 xDoc.PrintController = printController
             End With
-            ' The document is disposed after the preview closes, so the caller must not reuse
-            ' it; on cancel it is left undisposed.
+            ' The document is disposed after the preview closes; the caller still prints it later,
+            ' which Dispose does not prevent. On cancel it is left undisposed.
             xDoc.Dispose()
             xDoc = Nothing
             PsD.Dispose()

@@ -240,18 +240,18 @@ Public Module Ui
     ''' Starts a built program (frmMain's unless another is named) in a folder as the README does,
     ''' with Mono on the test's display, and waits for a new window with this title.
     ''' </summary>
-    Public Function StartProgram(folder As String, title As String, ByRef window As String, Optional program As String = Nothing) As Process
+    Public Function StartProgram(folder As String, title As String, ByRef window As String, Optional otherProgram As String = Nothing) As Process
         ' CodeBase, not Location: the test runner runs a shadow copy that lacks the program's config.
         Dim exe As String = New Uri(GetType(frmMain).Assembly.CodeBase).LocalPath
-        If program IsNot Nothing Then exe = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(exe), program))
+        If otherProgram IsNot Nothing Then exe = Path.Combine(Path.GetDirectoryName(exe), otherProgram)
         Dim info As New ProcessStartInfo("mono", """" & exe & """")
         info.WorkingDirectory = folder
         info.UseShellExecute = False
         info.EnvironmentVariables("MONO_IOMAP") = "all"
         Dim before As String() = Windows(title)
-        Dim started As Process = Process.Start(info)
+        Dim program As Process = Process.Start(info)
         window = NewWindow(title, before)
-        Return started
+        Return program
     End Function
 
     ''' <summary>Waits for a window with this title that is not one of those before.</summary>
