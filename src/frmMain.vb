@@ -313,7 +313,13 @@ Public Class frmMain
         Me.TVMain.Visible = False
         Me.TVMain.BeginUpdate()
         Me.TVMain.Nodes.Clear()
-        DirTree(sPath)
+        ' A root that can't be listed keeps its node alone; the error is shown and the tree
+        ' still comes back below.
+        Try
+            DirTree(sPath)
+        Catch Ex As Exception
+            MsgError(Ex.Message)
+        End Try
 
         If Me.CheckTimeStamp.Checked Then
             Me.TVMain.Nodes(0).Text = Me.TVMain.Nodes(0).Text & " as at " & Format(Now, "yyyy/M/d h:mm:ss tt")
@@ -377,8 +383,8 @@ Public Class frmMain
         tn = Me.TVMain.Nodes.Add(dir)
         Me.TVMain.Nodes(0).ImageIndex = 0
 
-        ' The root listing is outside any Try, so an error here reaches the handler in
-        ' ToolBar_ButtonClick.
+        ' The root listing is outside any Try, so an error here reaches the Catch in
+        ' NewDirectoryTree.
         For Each s In System.IO.Directory.GetDirectories(dir)
             'loop thru subDirs & recursively call self '
             mDirTree(s, tn)

@@ -282,7 +282,12 @@ Public Class frmYourMain
 
         TVMain.BeginUpdate()
         TVMain.Nodes.Clear()
-        DirTree(sPath)
+        ' A root that can't be listed keeps its node alone, and the tree still comes back below.
+        Try
+            DirTree(sPath)
+        Catch ex As Exception
+            MsgBox(sPath & " can't be accessed")
+        End Try
 
         ' A root with no children gets the closed icon.
         If IsNothing(TVMain.Nodes(0).FirstNode) Then

@@ -118,7 +118,13 @@ Public Class FrmMainTests
                 form.CheckFiles.Checked = True
                 Click(form, form.butRefresh)
                 Assert.Equal({"a", "a/one.txt"}, Paths(form.TVMain))
-            End Sub, PickFolder(root))
+                ' A root that is gone shows the error, and the tree comes back with the root alone.
+                Directory.Delete(root, True)
+                Click(form, form.butRefresh)
+                Assert.True(form.TVMain.Visible)
+                Assert.Empty(Paths(form.TVMain))
+                Assert.Contains(root, d.Messages.Single())
+            End Sub, PickFolder(root), Press("OK"))
     End Sub
 
     <Fact>

@@ -54,16 +54,35 @@ Public Class FrmYourMainTests
             End Sub, PickFolder(root), PickFolder(root))
     End Sub
 
+    ''' <summary>Sets this thread's file access user (65534 is nobody; 0 gives root its rights back).</summary>
+    <Runtime.InteropServices.DllImport("libc")> Private Shared Function setfsuid(uid As Integer) As Integer
+    End Function
+    <Runtime.InteropServices.DllImport("libc")> Private Shared Function chmod(path As String, mode As Integer) As Integer
+    End Function
+
     <Fact>
     Public Sub Y2_AFolderThatCannotBeAccessedLeavesTheTree()
         Dim gone As String = MakeFolder("y2gone")
+        Dim locked As String = MakeFolder("y2locked", "a/")
+        chmod(locked, 0)
         WithYourMain(
             Sub(form, d)
                 form.bDisk.PerformClick()
                 Assert.Equal(gone & " can't be accessed", d.Messages.Single())
                 Assert.Empty(form.ComboPaths.Items)
                 Assert.Equal("Please click on a disk button to create folder tree", form.TVMain.Nodes(0).Text)
-            End Sub, PickFolder(gone, Sub() Directory.Delete(gone)), Press("OK"))
+                ' A folder that a user without rights can't list: the root alone, and the toolbar still works.
+                Try
+                    form.bDisk.PerformClick()
+                Finally
+                    setfsuid(0)
+                End Try
+                Assert.Equal(locked & " can't be accessed", d.Messages(1))
+                Assert.True(form.TVMain.Visible)
+                Assert.Equal(locked, form.TVMain.Nodes(0).Text)
+                form.bRefresh.PerformClick()
+                Assert.Equal({"a"}, FrmMainTests.Paths(form.TVMain))
+            End Sub, PickFolder(gone, Sub() Directory.Delete(gone)), Press("OK"), PickFolder(locked, Sub() setfsuid(65534)), Press("OK"))
     End Sub
 
     <Fact>
