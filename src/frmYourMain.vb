@@ -1130,9 +1130,9 @@ Public Class frmYourMain
                 ' icon.
                 ContextMenuTVMainFolder.Enabled = Not ContextMenuTVMainFileOPenFolder.Enabled
                 ' Turns the node path into a file system path. A root text ending in a backslash
-                ' (such as a drive root) would give a doubled backslash, which the second Replace
-                ' collapses.
-                sSelectedPath = (TNx.FullPath.ToString).Replace(gSep, "\").Replace("\\", "\")
+                ' (such as a drive root) drops it before the separator, so a network path keeps its
+                ' leading double backslash.
+                sSelectedPath = (TNx.FullPath.ToString).Replace("\" & gSep, gSep).Replace(gSep, "\")
 
             Catch ex As Exception
 
@@ -1167,7 +1167,7 @@ Public Class frmYourMain
             ' A file zoom makes the file's parent folder the new root.
             Dim TNx As TreeNode = TVMain.SelectedNode.Parent
 
-            sSelectedPath = (TNx.FullPath.ToString).Replace(gSep, "\").Replace("\\", "\")
+            sSelectedPath = (TNx.FullPath.ToString).Replace("\" & gSep, gSep).Replace(gSep, "\")
             If sSelectedPath <> sNowFolder Then
                 If MsgBox("Change root folder from " & vbNewLine & sNowFolder & vbNewLine & "To" & vbNewLine & _
                           sSelectedPath, MsgBoxStyle.YesNo) <> MsgBoxResult.Yes Then Exit Sub
@@ -1185,7 +1185,7 @@ Public Class frmYourMain
         Try
             Dim TNx As TreeNode = TVMain.SelectedNode.Parent
 
-            sSelectedPath = (TNx.FullPath.ToString).Replace(gSep, "\").Replace("\\", "\")
+            sSelectedPath = (TNx.FullPath.ToString).Replace("\" & gSep, gSep).Replace(gSep, "\")
 
             Process.Start("explorer.exe", """" & sSelectedPath & """")
         Catch ex As Exception
