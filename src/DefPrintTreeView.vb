@@ -55,9 +55,13 @@ Public Class DefPrintTreeView
 		' Text starts one icon width right of X, so add that width.
 		mMaximumX += mIndent
 		c = New Bitmap(CInt(mMaximumX), CInt(y))
+		mGr.Dispose()
 		mGr = Graphics.FromImage(c)
 		mGr.Clear(Color.White)
 		mTreeLoad(n.Nodes(0), c)
+		' Measuring goes back to the small bitmap, so the caller may dispose the picture.
+		mGr.Dispose()
+		mGr = Graphics.FromImage(mTestBMP)
 		QueLoadTree = c
 	End Function
 

@@ -270,10 +270,14 @@ Public Class frmMain
             e.Graphics.DrawString(mHeading, mFont, Brushes.Black, mWidthMargin, mTopMargin)
             mTopMargin = mTopMargin + mItem
             e.Graphics.DrawImage(mBMP, mWidthMargin, mTopMargin)
+            mGraphics.Dispose()
+            mBMP.Dispose()
+            mFont.Dispose()
 
             If (mTrieviewPrintStartY) >= mTreeviewPrintBMP.Height Then
                 ' No Remaing Pages, So Set HasMorePages To False
                 e.HasMorePages = False
+                mTreeviewPrintBMP.Dispose()
                 ' Set back so the next preview or print takes a fresh snapshot.
                 gPrintFirstTime = True 'new print job
             Else

@@ -218,8 +218,12 @@ Public Class frmYourMain
             y2 += yd
 
             e.Graphics.DrawImage(oldBitmap, x2, y2)
+            g.Dispose()
+            oldBitmap.Dispose()
+            printFont.Dispose()
             If mTrieviewPrintStartY >= mTreeviewPrintBMP.Height Then
                 e.HasMorePages = False
+                mTreeviewPrintBMP.Dispose()
                 ' This must be reset here, or the next job, such as printing from the preview
                 ' window, would continue from the old offset.
                 bPrintFirstTime = True
