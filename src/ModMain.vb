@@ -333,57 +333,62 @@ Module ModMain
             Dim k As String
             Dim kSub As RegistryKey
             For Each item In rk.GetSubKeyNames
-                kSub = rk.OpenSubKey(item)
-                If Mid(kSub.Name, rkStart, 1) = "." Then
-                    Dim Extension As String = Mid(kSub.Name, rkStart + 1)
-                    Dim MaskFile As Boolean = True
-                    Dim Category As String = ""
-                    Dim Perceived As String = ""
-                    Dim ContentType As String = ""
-                    For Each k In kSub.GetValueNames
-                        Select Case k.ToLower
-                            Case ""
-                                Category = RegistryToken(kSub.GetValue(k).ToString)
-                            Case "noopen"
-                                MaskFile = False
-                            Case "backuphiddenfiles"
-                                MaskFile = False
-                            Case "cachevalue"
-                                MaskFile = False
-                            Case "perceivedtype"
-                                Perceived = RegistryToken(kSub.GetValue(k).ToString)
-                            Case "content type"
-                                ContentType = RegistryToken(kSub.GetValue(k).ToString)
-                        End Select
-                    Next
-                    Dim Ext As String = Extension.Trim.ToLower
-                    ' Only extensions with a non-empty default value are kept, and any key
-                    ' carrying NoOpen, BackupHiddenFiles or CacheValue is left out.
-                    If MaskFile And Category.Length > 0 And Ext.Length > 0 Then
-                        Dim FType As String = ""
-                        If Perceived.Length > 0 Then
-                            FType = Perceived
-                        Else
-                            FType = ContentType
+                ' A key that can't be opened or read is passed over, and each key is closed.
+                Try
+                    kSub = rk.OpenSubKey(item)
+                    If Mid(kSub.Name, rkStart, 1) = "." Then
+                        Dim Extension As String = Mid(kSub.Name, rkStart + 1)
+                        Dim MaskFile As Boolean = True
+                        Dim Category As String = ""
+                        Dim Perceived As String = ""
+                        Dim ContentType As String = ""
+                        For Each k In kSub.GetValueNames
+                            Select Case k.ToLower
+                                Case ""
+                                    Category = RegistryToken(kSub.GetValue(k).ToString)
+                                Case "noopen"
+                                    MaskFile = False
+                                Case "backuphiddenfiles"
+                                    MaskFile = False
+                                Case "cachevalue"
+                                    MaskFile = False
+                                Case "perceivedtype"
+                                    Perceived = RegistryToken(kSub.GetValue(k).ToString)
+                                Case "content type"
+                                    ContentType = RegistryToken(kSub.GetValue(k).ToString)
+                            End Select
+                        Next
+                        Dim Ext As String = Extension.Trim.ToLower
+                        ' Only extensions with a non-empty default value are kept, and any key
+                        ' carrying NoOpen, BackupHiddenFiles or CacheValue is left out.
+                        If MaskFile And Category.Length > 0 And Ext.Length > 0 Then
+                            Dim FType As String = ""
+                            If Perceived.Length > 0 Then
+                                FType = Perceived
+                            Else
+                                FType = ContentType
+                            End If
+                            Dim rw As DataRow = PrimeSet.NewRow
+                            rw("Extension") = Ext
+                            Select Case FType.Length
+                                Case 0
+                                    rw("FileType") = "File"
+                                Case 1
+                                    rw("FileType") = FType.ToUpper()
+                                Case Else
+                                    ' Capitalises only the first letter, so "image" or "IMAGE"
+                                    ' both become "Image".
+                                    rw("FileType") = Mid(FType, 1, 1).ToUpper & Mid(FType, 2).ToLower
+                            End Select
+                            ' Extension is the primary key, so two keys that match after Trim and
+                            ' ToLower would throw here; the second is then passed over.
+                            PrimeSet.Rows.Add(rw)
                         End If
-                        Dim rw As DataRow = PrimeSet.NewRow
-                        rw("Extension") = Ext
-                        Select Case FType.Length
-                            Case 0
-                                rw("FileType") = "File"
-                            Case 1
-                                rw("FileType") = FType.ToUpper()
-                            Case Else
-                                ' Capitalises only the first letter, so "image" or "IMAGE"
-                                ' both become "Image".
-                                rw("FileType") = Mid(FType, 1, 1).ToUpper & Mid(FType, 2).ToLower
-                        End Select
-                        ' Extension is the primary key, so two keys that match after Trim and
-                        ' ToLower would throw here; the outer Catch then ends the scan with
-                        ' the remaining keys unread and this table's changes left unaccepted.
-                        PrimeSet.Rows.Add(rw)
                     End If
-                End If
+                Catch
+                Finally
+                    If Not IsNothing(kSub) Then kSub.Close()
+                End Try
             Next
             PrimeSet.AcceptChanges()
         Catch ex As Exception

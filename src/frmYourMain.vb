@@ -897,63 +897,69 @@ Public Class frmYourMain
             Dim fin1 As Microsoft.Win32.RegistryKey
             For Each sSubname In fin.GetSubKeyNames()
 
-                fin1 = fin.OpenSubKey(sSubname)
+                ' A key that can't be opened or read is passed over, and each key is closed.
+                Try
+                    fin1 = fin.OpenSubKey(sSubname)
 
-                ' Only extension keys, whose names start with a dot, are read.
-                If Mid(fin1.Name, iOffset, 1) = "." Then
-                    sSub = Mid(fin1.Name, iOffset + 1)
-                    bFileOpen = True
-                    sPrime = ""
-                    sFILETYPE = ""
-                    sConTent = ""
-                    Dim sNamex As String
-                    For Each sNamex In fin1.GetValueNames()
+                    ' Only extension keys, whose names start with a dot, are read.
+                    If Mid(fin1.Name, iOffset, 1) = "." Then
+                        sSub = Mid(fin1.Name, iOffset + 1)
+                        bFileOpen = True
+                        sPrime = ""
+                        sFILETYPE = ""
+                        sConTent = ""
+                        Dim sNamex As String
+                        For Each sNamex In fin1.GetValueNames()
 
-                        Select Case sNamex.ToLower
-                            Case ""
-                                sPrime = RegistryToken(fin1.GetValue(sNamex).ToString)
-                            Case "noopen", "backuphiddenFiles", "cachevalue"
-                                bFileOpen = False
-                            Case "perceivedtype"
-                                sFILETYPE = RegistryToken(fin1.GetValue(sNamex).ToString)
-                            Case "content type"
-                                sConTent = RegistryToken(fin1.GetValue(sNamex).ToString)
-                        End Select
+                            Select Case sNamex.ToLower
+                                Case ""
+                                    sPrime = RegistryToken(fin1.GetValue(sNamex).ToString)
+                                Case "noopen", "backuphiddenFiles", "cachevalue"
+                                    bFileOpen = False
+                                Case "perceivedtype"
+                                    sFILETYPE = RegistryToken(fin1.GetValue(sNamex).ToString)
+                                Case "content type"
+                                    sConTent = RegistryToken(fin1.GetValue(sNamex).ToString)
+                            End Select
 
-                    Next
+                        Next
 
 
 
-                    sSub = sSub.Trim.ToLower
-                    ' An extension is kept only if it has a default value and none of the flags
-                    ' that clear bFileOpen. Its type comes from PerceivedType, else Content Type,
-                    ' else "File".
-                    If bFileOpen And sPrime.Length > 0 And sSub.Length > 0 Then
+                        sSub = sSub.Trim.ToLower
+                        ' An extension is kept only if it has a default value and none of the flags
+                        ' that clear bFileOpen. Its type comes from PerceivedType, else Content Type,
+                        ' else "File".
+                        If bFileOpen And sPrime.Length > 0 And sSub.Length > 0 Then
 
-                        sTemp = ""
-                        If sFILETYPE.Length > 0 Then
-                            sTemp = sFILETYPE
-                        Else
-                            sTemp = sConTent
+                            sTemp = ""
+                            If sFILETYPE.Length > 0 Then
+                                sTemp = sFILETYPE
+                            Else
+                                sTemp = sConTent
+                            End If
+
+                            drRow = PrimeSet.NewRow
+
+                            drRow.Item("Extension") = sSub
+                            Select Case sTemp.Length
+                                Case 0
+                                    drRow.Item("FileType") = "File"
+                                Case 1
+                                    drRow.Item("FileType") = sTemp.ToUpper
+                                Case Else
+                                    ' Capitalises the first letter, so "text" gives "Text".
+                                    drRow.Item("FileType") = Mid(sTemp, 1, 1).ToUpper & Mid(sTemp, 2).ToLower
+                            End Select
+
+                            PrimeSet.Rows.Add(drRow)
+
                         End If
-
-                        drRow = PrimeSet.NewRow
-
-                        drRow.Item("Extension") = sSub
-                        Select Case sTemp.Length
-                            Case 0
-                                drRow.Item("FileType") = "File"
-                            Case 1
-                                drRow.Item("FileType") = sTemp.ToUpper
-                            Case Else
-                                ' Capitalises the first letter, so "text" gives "Text".
-                                drRow.Item("FileType") = Mid(sTemp, 1, 1).ToUpper & Mid(sTemp, 2).ToLower
-                        End Select
-
-                        PrimeSet.Rows.Add(drRow)
-
                     End If
-                End If
+                Catch
+                Finally
+                    If Not IsNothing(fin1) Then fin1.Close()
+                End Try
             Next
             PrimeSet.AcceptChanges()
         Catch ex As Exception
