@@ -52,9 +52,9 @@ Partial Class frmYourMain
         Me.ContextMenuTVMainFolder = New System.Windows.Forms.ToolStripMenuItem
         Me.ContextMenuTVMainFolderZoom = New System.Windows.Forms.ToolStripMenuItem
         Me.ContextMenuTVMainFolderOpen = New System.Windows.Forms.ToolStripMenuItem
-        Me.ContextMenuTVMainFileOPenFolder = New System.Windows.Forms.ToolStripMenuItem
+        Me.ContextMenuTVMainFile = New System.Windows.Forms.ToolStripMenuItem
         Me.ContextMenuTVMainFileZoom = New System.Windows.Forms.ToolStripMenuItem
-        Me.ContextMenuTVMainFileZoomOpenFolder = New System.Windows.Forms.ToolStripMenuItem
+        Me.ContextMenuTVMainFileOpen = New System.Windows.Forms.ToolStripMenuItem
         Me.ContextMenuTVMainFileOpenFile = New System.Windows.Forms.ToolStripMenuItem
         Me.Panel1.SuspendLayout()
         Me.ContextMenuTVMain.SuspendLayout()
@@ -289,7 +289,7 @@ Partial Class frmYourMain
         '
         'ContextMenuTVMain
         '
-        Me.ContextMenuTVMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ContextMenuTVMainFolder, Me.ContextMenuTVMainFileOPenFolder})
+        Me.ContextMenuTVMain.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ContextMenuTVMainFolder, Me.ContextMenuTVMainFile})
         Me.ContextMenuTVMain.Name = "ContextMenuTVMain"
         Me.ContextMenuTVMain.Size = New System.Drawing.Size(114, 48)
         '
@@ -312,12 +312,12 @@ Partial Class frmYourMain
         Me.ContextMenuTVMainFolderOpen.Size = New System.Drawing.Size(157, 22)
         Me.ContextMenuTVMainFolderOpen.Text = "Open Explorer"
         '
-        'ContextMenuTVMainFileOPenFolder
+        'ContextMenuTVMainFile
         '
-        Me.ContextMenuTVMainFileOPenFolder.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ContextMenuTVMainFileZoom, Me.ContextMenuTVMainFileZoomOpenFolder, Me.ContextMenuTVMainFileOpenFile})
-        Me.ContextMenuTVMainFileOPenFolder.Name = "ContextMenuTVMainFileOPenFolder"
-        Me.ContextMenuTVMainFileOPenFolder.Size = New System.Drawing.Size(152, 22)
-        Me.ContextMenuTVMainFileOPenFolder.Text = "File"
+        Me.ContextMenuTVMainFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.ContextMenuTVMainFileZoom, Me.ContextMenuTVMainFileOpen, Me.ContextMenuTVMainFileOpenFile})
+        Me.ContextMenuTVMainFile.Name = "ContextMenuTVMainFile"
+        Me.ContextMenuTVMainFile.Size = New System.Drawing.Size(152, 22)
+        Me.ContextMenuTVMainFile.Text = "File"
         '
         'ContextMenuTVMainFileZoom
         '
@@ -325,11 +325,11 @@ Partial Class frmYourMain
         Me.ContextMenuTVMainFileZoom.Size = New System.Drawing.Size(146, 22)
         Me.ContextMenuTVMainFileZoom.Text = "Zoom"
         '
-        'ContextMenuTVMainFileZoomOpenFolder
+        'ContextMenuTVMainFileOpen
         '
-        Me.ContextMenuTVMainFileZoomOpenFolder.Name = "ContextMenuTVMainFileZoomOpenFolder"
-        Me.ContextMenuTVMainFileZoomOpenFolder.Size = New System.Drawing.Size(157, 22)
-        Me.ContextMenuTVMainFileZoomOpenFolder.Text = "Open Explorer"
+        Me.ContextMenuTVMainFileOpen.Name = "ContextMenuTVMainFileOpen"
+        Me.ContextMenuTVMainFileOpen.Size = New System.Drawing.Size(157, 22)
+        Me.ContextMenuTVMainFileOpen.Text = "Open Explorer"
         '
         'ContextMenuTVMainFileOpenFile
         '
@@ -370,10 +370,10 @@ Partial Class frmYourMain
     Friend WithEvents ContextMenuTVMainFolder As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ContextMenuTVMainFolderZoom As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ContextMenuTVMainFolderOpen As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ContextMenuTVMainFileOPenFolder As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ContextMenuTVMainFile As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ContextMenuTVMainFileZoom As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ContextMenuTVMainFileOpenFile As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents ContextMenuTVMainFileZoomOpenFolder As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ContextMenuTVMainFileOpen As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents TVMain As System.Windows.Forms.TreeView
 
 End Class

@@ -1129,16 +1129,16 @@ Public Class frmYourMain
         ' folder is loaded.
         If bIsLoading Or sNowFolder = "" Then
             ContextMenuTVMainFolder.Enabled = False
-            ContextMenuTVMainFileOPenFolder.Enabled = False
+            ContextMenuTVMainFile.Enabled = False
         Else
             Try
 
                 Dim TNx As TreeNode = TVMain.SelectedNode
 
-                ContextMenuTVMainFileOPenFolder.Enabled = (TNx.ImageIndex = iIconFile)
+                ContextMenuTVMainFile.Enabled = (TNx.ImageIndex = iIconFile)
                 ' Exactly one of the Folder and File submenus is enabled, chosen by the node's
                 ' icon.
-                ContextMenuTVMainFolder.Enabled = Not ContextMenuTVMainFileOPenFolder.Enabled
+                ContextMenuTVMainFolder.Enabled = Not ContextMenuTVMainFile.Enabled
                 ' Turns the node path into a file system path. A root text ending in a backslash
                 ' (such as a drive root) drops it before the separator, so a network path keeps its
                 ' leading double backslash.
@@ -1191,7 +1191,7 @@ Public Class frmYourMain
         End Try
 
     End Sub
-    Private Sub ContextMenuTVMainFileZoomOpenFolder_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ContextMenuTVMainFileZoomOpenFolder.Click
+    Private Sub ContextMenuTVMainFileOpen_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ContextMenuTVMainFileOpen.Click
         Try
             Dim TNx As TreeNode = TVMain.SelectedNode.Parent
 

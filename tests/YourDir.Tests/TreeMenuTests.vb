@@ -19,7 +19,7 @@ Public Class TreeMenuTests
             Sub(form, d)
                 OpenMenu(form)
                 Assert.False(form.ContextMenuTVMainFolder.Enabled)
-                Assert.False(form.ContextMenuTVMainFileOPenFolder.Enabled)
+                Assert.False(form.ContextMenuTVMainFile.Enabled)
             End Sub)
     End Sub
 
@@ -37,7 +37,7 @@ Public Class TreeMenuTests
                 form.bDisk.PerformClick()
                 OpenMenu(form, nodePath)
                 Assert.Equal(Not isFile, form.ContextMenuTVMainFolder.Enabled)
-                Assert.Equal(isFile, form.ContextMenuTVMainFileOPenFolder.Enabled)
+                Assert.Equal(isFile, form.ContextMenuTVMainFile.Enabled)
                 zoom(form).PerformClick()
                 Assert.Equal(root, form.TVMain.Nodes(0).Text)
                 zoom(form).PerformClick()
