@@ -32,7 +32,7 @@ Module ModMain
     Public PrimeSet As New DataTable("p")
     Public MyExp As New DataTable("Export")
     Public onceOnly As Boolean = False
-    Public Sub aaaStart()
+    Public Sub CreateExportTables()
         ' Adding the same tables to MyDS a second time would throw, so the schema is only
         ' built on the first call.
         If Not onceOnly Then

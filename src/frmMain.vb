@@ -169,7 +169,7 @@ Public Class frmMain
                 DatFileWrite()
             End If
             '------------------------------
-            aaaStart()
+            CreateExportTables()
             DatFileRead()
             Me.TextBoxLimit.Text = mMaxFileNumber.ToString
             '-----------------------------

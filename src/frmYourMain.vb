@@ -78,7 +78,7 @@ Public Class frmYourMain
     Private Sub frmYourMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             SoftAgree()
-            aaaStart()
+            CreateExportTables()
             TextBoxLimit.Text = mMaxFileNumber.ToString
 
             gIcons = Icons
@@ -104,7 +104,7 @@ Public Class frmYourMain
     ''' Builds the table schemas. Adding a column name that already exists throws, so this runs
     ''' once, at load.
     ''' </summary>
-    Private Sub aaaStart()
+    Private Sub CreateExportTables()
 
         Dim mCol As DataColumn
 
