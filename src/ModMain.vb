@@ -29,7 +29,7 @@ Module ModMain
     Public gbFileScan As Boolean = False
     Public gSep As Char = "<"c
     Public MyDS As New DataSet("Export")
-    Public PrimeSet As New DataTable("p")
+    Public FileTypes As New DataTable("p")
     Public MyExp As New DataTable("Export")
     Public onceOnly As Boolean = False
     Public Sub CreateExportTables()
@@ -66,14 +66,14 @@ Module ModMain
             'The Extension Table
             MyCol = New DataColumn("Extension", GetType(System.String))
             MyCol.AllowDBNull = False
-            PrimeSet.Columns.Add(MyCol)
+            FileTypes.Columns.Add(MyCol)
             Dim pk(0) As DataColumn
             pk(0) = MyCol
-            PrimeSet.PrimaryKey = pk
+            FileTypes.PrimaryKey = pk
             MyCol = New DataColumn("FileType", GetType(System.String))
             MyCol.AllowDBNull = False
-            PrimeSet.Columns.Add(MyCol)
-            MyDS.Tables.Add(PrimeSet)
+            FileTypes.Columns.Add(MyCol)
+            MyDS.Tables.Add(FileTypes)
 
         End If
     End Sub
@@ -320,7 +320,7 @@ Module ModMain
         Catch ex As Exception
         End Try
     End Sub
-    Public Sub PrimeSetReadRegistry()
+    Public Sub FileTypesReadRegistry()
         'root key is called HKEY_CLASSES_ROOT
         Try
             Dim rk = Registry.ClassesRoot
@@ -328,8 +328,8 @@ Module ModMain
             ' is 1-based, so this is the first character after the backslash; for
             ' "HKEY_CLASSES_ROOT" (17 characters) it is position 19.
             Dim rkStart As Integer = rk.Name.Length + 2
-            PrimeSet.Rows.Clear()
-            PrimeSet.AcceptChanges()
+            FileTypes.Rows.Clear()
+            FileTypes.AcceptChanges()
             Dim k As String
             Dim kSub As RegistryKey
             For Each item In rk.GetSubKeyNames
@@ -368,7 +368,7 @@ Module ModMain
                             Else
                                 FType = ContentType
                             End If
-                            Dim rw As DataRow = PrimeSet.NewRow
+                            Dim rw As DataRow = FileTypes.NewRow
                             rw("Extension") = Ext
                             Select Case FType.Length
                                 Case 0
@@ -382,7 +382,7 @@ Module ModMain
                             End Select
                             ' Extension is the primary key, so two keys that match after Trim and
                             ' ToLower would throw here; the second is then passed over.
-                            PrimeSet.Rows.Add(rw)
+                            FileTypes.Rows.Add(rw)
                         End If
                     End If
                 Catch
@@ -390,7 +390,7 @@ Module ModMain
                     If Not IsNothing(kSub) Then kSub.Close()
                 End Try
             Next
-            PrimeSet.AcceptChanges()
+            FileTypes.AcceptChanges()
         Catch ex As Exception
         End Try
     End Sub

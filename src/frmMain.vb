@@ -561,7 +561,7 @@ Public Class frmMain
         MyExp.Rows.Clear()
         MyExp.AcceptChanges()
         MyIndex = 0
-        PrimeSetReadRegistry()
+        FileTypesReadRegistry()
         ExportNode(Me.TVMain.Nodes(0))
         Dim vDR As DataRow
         Dim mI As Integer
@@ -600,10 +600,10 @@ Public Class frmMain
                     vDR("Size") = mFile.Length
                     vDR("LastWriteTime") = FormatTime(mFile.LastWriteTime)
 
-                    ' Rows.Find needs a primary key on PrimeSet. The key looked up is the
+                    ' Rows.Find needs a primary key on FileTypes. The key looked up is the
                     ' lower-case extension without the dot, so ".TXT" gives "txt". With no match
                     ' the type is "File".
-                    mDRT = PrimeSet.Rows.Find(mFile.Extension.Trim.ToLower.TrimStart("."))
+                    mDRT = FileTypes.Rows.Find(mFile.Extension.Trim.ToLower.TrimStart("."))
                     If IsNothing(mDRT) Then
                         vDR("Type") = "File"
                     Else
@@ -632,8 +632,8 @@ Public Class frmMain
             Next
             sw.Close()
             MyExp.Rows.Clear()
-            ' Cleared after writing. PrimeSetReadRegistry runs again at the start of every export.
-            PrimeSet.Rows.Clear()
+            ' Cleared after writing. FileTypesReadRegistry runs again at the start of every export.
+            FileTypes.Rows.Clear()
 
             MyDS.AcceptChanges()
             MsgReady()

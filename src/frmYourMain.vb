@@ -141,15 +141,15 @@ Public Class frmYourMain
         mCol = New DataColumn("Extension", GetType(String))
         mCol.AllowDBNull = False
         mPrimarycol(0) = mCol
-        PrimeSet.Columns.Add(mCol)
+        FileTypes.Columns.Add(mCol)
 
         ' The primary key lets Rows.Find look up a file type by extension during export.
-        PrimeSet.PrimaryKey = mPrimarycol
+        FileTypes.PrimaryKey = mPrimarycol
 
         mCol = New DataColumn("FileType", GetType(String))
         mCol.AllowDBNull = False
-        PrimeSet.Columns.Add(mCol)
-        MyDS.Tables.Add(PrimeSet)
+        FileTypes.Columns.Add(mCol)
+        MyDS.Tables.Add(FileTypes)
     End Sub
 
     Private Sub mTreeviewPrintDoc_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles mTreeviewPrintDoc.PrintPage
@@ -505,7 +505,7 @@ Public Class frmYourMain
         MyIndex = 0
 
 
-        PrimesetReadRegistry()
+        FileTypesReadRegistry()
         ExportNode(TVMain.Nodes(0))
         For Each drRow In MyExp.Rows
 
@@ -544,10 +544,10 @@ Public Class frmYourMain
                     drRow.Item("LastWriteTime") = FormatTime(fin.LastWriteTime)
 
 
-                    ' Matches the keys PrimesetReadRegistry stores: lower case with no leading
+                    ' Matches the keys FileTypesReadRegistry stores: lower case with no leading
                     ' dot, so ".TXT" gives "txt".
                     sEXT = fin.Extension.Trim.ToLower.TrimStart("."c)
-                    Dim drP As DataRow = PrimeSet.Rows.Find(sEXT)
+                    Dim drP As DataRow = FileTypes.Rows.Find(sEXT)
                     If IsNothing(drP) Then
                         drRow.Item("Type") = "File"
                     Else
@@ -576,7 +576,7 @@ Public Class frmYourMain
 
             ' The registry lookup table is rebuilt on each export and emptied again here.
             MyExp.Rows.Clear()
-            PrimeSet.Rows.Clear()
+            FileTypes.Rows.Clear()
             MyDS.AcceptChanges()
             Cursor.Current = Cursors.Default
 
@@ -876,7 +876,7 @@ Public Class frmYourMain
     End Sub
 
 
-    Private Sub PrimesetReadRegistry()
+    Private Sub FileTypesReadRegistry()
         Dim bFileOpen As Boolean
         Dim sSub, sPrime, sConTent, sFILETYPE, sTemp As String
 
@@ -890,8 +890,8 @@ Public Class frmYourMain
             ' Mid is 1-based and the subkey name follows a backslash. "HKEY_CLASSES_ROOT" is 17
             ' long, so character 19 is the first character of the subkey name.
             iOffset = fin.Name.Length + 2
-            PrimeSet.Rows.Clear()
-            PrimeSet.AcceptChanges()
+            FileTypes.Rows.Clear()
+            FileTypes.AcceptChanges()
 
             Dim sSubname As String
             Dim fin1 As Microsoft.Win32.RegistryKey
@@ -939,7 +939,7 @@ Public Class frmYourMain
                                 sTemp = sConTent
                             End If
 
-                            drRow = PrimeSet.NewRow
+                            drRow = FileTypes.NewRow
 
                             drRow.Item("Extension") = sSub
                             Select Case sTemp.Length
@@ -952,7 +952,7 @@ Public Class frmYourMain
                                     drRow.Item("FileType") = Mid(sTemp, 1, 1).ToUpper & Mid(sTemp, 2).ToLower
                             End Select
 
-                            PrimeSet.Rows.Add(drRow)
+                            FileTypes.Rows.Add(drRow)
 
                         End If
                     End If
@@ -961,7 +961,7 @@ Public Class frmYourMain
                     If Not IsNothing(fin1) Then fin1.Close()
                 End Try
             Next
-            PrimeSet.AcceptChanges()
+            FileTypes.AcceptChanges()
         Catch ex As Exception
 
         End Try

@@ -85,9 +85,9 @@ Public Module Ui
         MyDS.Tables.Clear()
         MyExp.Rows.Clear()
         MyExp.Columns.Clear()
-        PrimeSet.Rows.Clear()
-        PrimeSet.PrimaryKey = Nothing
-        PrimeSet.Columns.Clear()
+        FileTypes.Rows.Clear()
+        FileTypes.PrimaryKey = Nothing
+        FileTypes.Columns.Clear()
         onceOnly = False
         form.Show()
         Application.DoEvents()
