@@ -136,12 +136,12 @@ Public Class frmMain
 
         MsgWait()
         Dim tn As New TreeNode("?")
-        tn.ImageIndex = 0
+        tn.ImageIndex = gIconFolderOpen
         tn.Text = "Please click on a disk button to create directory tree"
         tn.SelectedImageIndex = tn.ImageIndex
         '---------------------------------------
         Dim mNotice As New TreeNode("?")
-        mNotice.ImageIndex = 1 ' file icon
+        mNotice.ImageIndex = gIconFolderClosed
         mNotice.SelectedImageIndex = mNotice.ImageIndex
         mNotice.Text = "Please note that after changing any options you need to refresh or recreate the directory tree"
         '----------------------------------
@@ -178,10 +178,10 @@ Public Class frmMain
             Me.TVMain.PathSeparator = gSep
             FileNew()
             '----------------------
-            Me.CheckFiles.Checked = gOptions(1) = 1
-            Me.CheckTimeStamp.Checked = gOptions(2) = 1
-            Me.TextBoxLimit.Text = gOptions(3).ToString
-            Me.TextBoxLevels.Text = gOptions(4).ToString
+            Me.CheckFiles.Checked = gOptions(gOptFileShow) = 1
+            Me.CheckTimeStamp.Checked = gOptions(gOptTimeStamp) = 1
+            Me.TextBoxLimit.Text = gOptions(gOptMaxLimit).ToString
+            Me.TextBoxLevels.Text = gOptions(gOptMaxLevels).ToString
             ' -------------------------------
             MsgReady()
             Me.WindowState = FormWindowState.Maximized
@@ -332,8 +332,8 @@ Public Class frmMain
         End If
         If IsNothing(Me.TVMain.Nodes(0).FirstNode) Then
             ' no folder and no file
-            Me.TVMain.Nodes(0).ImageIndex = 1
-            Me.TVMain.Nodes(0).SelectedImageIndex = 1
+            Me.TVMain.Nodes(0).ImageIndex = gIconFolderClosed
+            Me.TVMain.Nodes(0).SelectedImageIndex = gIconFolderClosed
         End If
         TVMain.ExpandAll()
         Me.TVMain.EndUpdate()
@@ -348,13 +348,13 @@ Public Class frmMain
     End Sub
     Private Sub frmMain_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         Try
-            ' Normalises the text boxes first, so only checked values are saved in gOptions(3) and
-            ' gOptions(4).
+            ' Normalises the text boxes first, so only checked values are saved in
+            ' gOptions(gOptMaxLimit) and gOptions(gOptMaxLevels).
             MaxLimit()
-            gOptions(1) = IIf(Me.CheckFiles.Checked, 1, 0)
-            gOptions(2) = IIf(Me.CheckTimeStamp.Checked, 1, 0)
-            gOptions(3) = Val(Me.TextBoxLimit.Text)
-            gOptions(4) = Val(Me.TextBoxLevels.Text)
+            gOptions(gOptFileShow) = IIf(Me.CheckFiles.Checked, 1, 0)
+            gOptions(gOptTimeStamp) = IIf(Me.CheckTimeStamp.Checked, 1, 0)
+            gOptions(gOptMaxLimit) = Val(Me.TextBoxLimit.Text)
+            gOptions(gOptMaxLevels) = Val(Me.TextBoxLevels.Text)
             ' A failure while saving is swallowed, and the Finally block still ends the process
             ' with End.
             DatFileWrite()
@@ -385,7 +385,7 @@ Public Class frmMain
         Dim s As String
         Dim tn As TreeNode
         tn = Me.TVMain.Nodes.Add(dir)
-        Me.TVMain.Nodes(0).ImageIndex = 0
+        Me.TVMain.Nodes(0).ImageIndex = gIconFolderOpen
 
         ' The root listing is outside any Try, so an error here reaches the Catch in
         ' NewDirectoryTree.
@@ -422,14 +422,14 @@ Public Class frmMain
             ' Added before its contents are read, so an unreadable folder still appears, with no
             ' children.
             parentNode.Nodes.Add(tn)
-            tn.ImageIndex = 0
+            tn.ImageIndex = gIconFolderOpen
 
             ' Folders below the depth limit stay in the tree with no children, so mDirAdjustIcons
             ' later gives them the empty folder icon.
             If NestingLevelContinue(tn) Then
                 For Each s In System.IO.Directory.GetDirectories(dir)
                     'loop thru subDirs & recursively call self'
-                    tn.ImageIndex = 0  ' folder icon
+                    tn.ImageIndex = gIconFolderOpen
                     mDirTree(s, tn)
                 Next
                 mFileTree(dir, tn)
@@ -462,9 +462,9 @@ Public Class frmMain
     End Function
     Private Sub mDirAdjustIcons(ByVal n As TreeNode)
 
-        If n.ImageIndex = 0 Then
+        If n.ImageIndex = gIconFolderOpen Then
             If IsNothing(n.FirstNode) Then
-                n.ImageIndex = 1
+                n.ImageIndex = gIconFolderClosed
             End If
         End If
         n.SelectedImageIndex = n.ImageIndex
@@ -489,8 +489,8 @@ Public Class frmMain
             mCount = mCount + 1 'add each file to parent dir'
             If mCount >= mMaxFileNumber Then Exit Sub
             tn = New TreeNode(System.IO.Path.GetFileName(s))
-            tn.ImageIndex = 2
-            tn.SelectedImageIndex = 2
+            tn.ImageIndex = gIconFile
+            tn.SelectedImageIndex = gIconFile
             parentNode.Nodes.Add(tn)
         Next
 
@@ -660,7 +660,7 @@ Public Class frmMain
         ' The icon index doubles as the node type. Only index 2 marks a file, so 0 and 1 both
         ' export as folders, including empty, unreadable or depth-limited ones. Changing the icon
         ' indices in mFileTree or mDirAdjustIcons changes the CSV.
-        If n.ImageIndex = 2 Then  ' files
+        If n.ImageIndex = gIconFile Then
             vDT("Folder") = False
         Else
             vDT("Folder") = True  ' folder
