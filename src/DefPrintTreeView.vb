@@ -39,8 +39,6 @@ Public Class DefPrintTreeView
 	''' </summary>
 	Function QueLoadTree(ByVal n As TreeView) As Bitmap
 		Dim c As Bitmap
-		Dim mY As Single
-		Dim mMaxWidth As Single
 		mMaximumX = 0
 		mPrintLineHeight = gIcons.ImageSize.Height + 2
 		mYHalf = mPrintLineHeight / 2

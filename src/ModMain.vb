@@ -126,7 +126,6 @@ Module ModMain
             ' before the preview starts rendering pages.
             gPrintPageNumber = 0
             gPrintFirstTime = True
-            Dim prPS As New System.Drawing.Printing.PrinterSettings
             Dim PVd As New System.Windows.Forms.PrintPreviewDialog
 
             With PVd
@@ -256,7 +255,7 @@ Module ModMain
             MsgReady()
             ' Returns True only when the user answers No; Yes, or any exception, leaves the
             ' result False.
-            MsgAsk = CBool((MessageBox.Show(m, MyName, MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question) = Windows.Forms.DialogResult.No))
+            MsgAsk = MessageBox.Show(m, MyName, MessageBoxButtons.YesNo, System.Windows.Forms.MessageBoxIcon.Question) = Windows.Forms.DialogResult.No
         Catch ex As Exception
         End Try
     End Function

@@ -311,7 +311,6 @@ Public Class frmMain
         ' Kept so Refresh rescans the same root and the export can rebuild real paths.
         mNowPath = sPath
         MsgWait()
-        Dim tn As New TreeNode("x")
         ' Hidden and inside BeginUpdate while nodes are added, so the control does not redraw for
         ' each one.
         Me.TVMain.Visible = False

@@ -244,7 +244,6 @@ Public Class frmYourMain
     Private Sub NewDirectoryTree(Optional ByVal sPath As String = "")
         Dim bOK As Boolean
 
-        Dim node As TreeNode
         If sPath = "" Then
             'Load folder and sub folder
             Dim folderDlg As New FolderBrowserDialog
@@ -280,7 +279,6 @@ Public Class frmYourMain
         ComboPaths.Text = sNowFolder
         bComboLoad = False
         Cursor.Current = Cursors.WaitCursor
-        node = New TreeNode("x")
 
         TVMain.Visible = False
 
@@ -991,7 +989,6 @@ Public Class frmYourMain
     ''' </summary>
     Private Sub PrintToPrinter(ByVal xDoc As PrintDocument)
 
-        Dim prnSetting As System.Drawing.Printing.PrinterSettings
         Dim page As Windows.Forms.PageSetupDialog
 
         Try
@@ -1029,8 +1026,6 @@ Public Class frmYourMain
 
             iPrintPageNumber = 0
             bPrintFirstTime = True
-
-            prnSetting = New System.Drawing.Printing.PrinterSettings
 
             Dim dd As System.Windows.Forms.PrintPreviewDialog = New System.Windows.Forms.PrintPreviewDialog
 
@@ -1142,7 +1137,7 @@ Public Class frmYourMain
                 ' Turns the node path into a file system path. A root text ending in a backslash
                 ' (such as a drive root) drops it before the separator, so a network path keeps its
                 ' leading double backslash.
-                sSelectedPath = (TNx.FullPath.ToString).Replace("\" & gSep, gSep).Replace(gSep, "\")
+                sSelectedPath = TNx.FullPath.Replace("\" & gSep, gSep).Replace(gSep, "\")
 
             Catch ex As Exception
 
@@ -1177,7 +1172,7 @@ Public Class frmYourMain
             ' A file zoom makes the file's parent folder the new root.
             Dim TNx As TreeNode = TVMain.SelectedNode.Parent
 
-            sSelectedPath = (TNx.FullPath.ToString).Replace("\" & gSep, gSep).Replace(gSep, "\")
+            sSelectedPath = TNx.FullPath.Replace("\" & gSep, gSep).Replace(gSep, "\")
             If sSelectedPath <> sNowFolder Then
                 If MsgBox("Change root folder from " & vbNewLine & sNowFolder & vbNewLine & "To" & vbNewLine & _
                           sSelectedPath, MsgBoxStyle.YesNo) <> MsgBoxResult.Yes Then Exit Sub
@@ -1195,7 +1190,7 @@ Public Class frmYourMain
         Try
             Dim TNx As TreeNode = TVMain.SelectedNode.Parent
 
-            sSelectedPath = (TNx.FullPath.ToString).Replace("\" & gSep, gSep).Replace(gSep, "\")
+            sSelectedPath = TNx.FullPath.Replace("\" & gSep, gSep).Replace(gSep, "\")
 
             Process.Start("explorer.exe", """" & sSelectedPath & """")
         Catch ex As Exception
