@@ -37,7 +37,7 @@ Public Class DefPrintTreeView
 	''' Three passes over the first root only: record each node's row and indent, copy its parent's
 	''' position, then draw. Siblings of that root are not drawn.
 	''' </summary>
-	Function QueLoadTree(ByVal n As TreeView) As Bitmap
+	Function DrawTree(ByVal n As TreeView) As Bitmap
 		Dim c As Bitmap
 		mMaximumX = 0
 		mPrintLineHeight = gIcons.ImageSize.Height + 2
@@ -60,7 +60,7 @@ Public Class DefPrintTreeView
 		' Measuring goes back to the small bitmap, so the caller may dispose the picture.
 		mGr.Dispose()
 		mGr = Graphics.FromImage(mTestBMP)
-		QueLoadTree = c
+		DrawTree = c
 	End Function
 
 	Private Sub mTreeRecAdd(ByVal n As TreeNode)

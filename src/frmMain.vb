@@ -79,19 +79,19 @@ Public Class frmMain
                         ' .JPEG work. An extension of .jpg falls to Case Else.
                         Select Case mType
                             Case Is = "Bmp"
-                                mTreeview = gPrintTreeview.QueLoadTree(Me.TVMain)
+                                mTreeview = gPrintTreeview.DrawTree(Me.TVMain)
                                 mTreeview.Save(mFile, Drawing.Imaging.ImageFormat.Bmp)
                             Case Is = "Gif"
-                                mTreeview = gPrintTreeview.QueLoadTree(Me.TVMain)
+                                mTreeview = gPrintTreeview.DrawTree(Me.TVMain)
                                 mTreeview.Save(mFile, Drawing.Imaging.ImageFormat.Gif)
                             Case Is = "Jpeg"
-                                mTreeview = gPrintTreeview.QueLoadTree(Me.TVMain)
+                                mTreeview = gPrintTreeview.DrawTree(Me.TVMain)
                                 mTreeview.Save(mFile, Drawing.Imaging.ImageFormat.Jpeg)
                             Case Is = "Tiff"
-                                mTreeview = gPrintTreeview.QueLoadTree(Me.TVMain)
+                                mTreeview = gPrintTreeview.DrawTree(Me.TVMain)
                                 mTreeview.Save(mFile, Drawing.Imaging.ImageFormat.Tiff)
                             Case Is = "Wmf"
-                                mTreeview = gPrintTreeview.QueLoadTree(Me.TVMain)
+                                mTreeview = gPrintTreeview.DrawTree(Me.TVMain)
                                 mTreeview.Save(mFile, Drawing.Imaging.ImageFormat.Wmf)
                             Case Else
                                 MsgReady()
@@ -234,7 +234,7 @@ Public Class frmMain
             If gPrintFirstTime Then
                 gPrintPageNumber = 0
                 mTrieviewPrintStartY = 0
-                mTreeviewPrintBMP = gPrintTreeview.QueLoadTree(Me.TVMain)
+                mTreeviewPrintBMP = gPrintTreeview.DrawTree(Me.TVMain)
             End If
 
             ' Printable rows per page, rounded down to whole rows so no tree row is cut between

@@ -187,7 +187,7 @@ Public Class frmYourMain
             If bPrintFirstTime Then
                 iPrintPageNumber = 0
                 mTrieviewPrintStartY = 0
-                mTreeviewPrintBMP = gPrintTreeview.QueLoadTree(TVMain)
+                mTreeviewPrintBMP = gPrintTreeview.DrawTree(TVMain)
             End If
 
             ' Page slice height: the printable height minus the top margin and three line steps,
@@ -761,22 +761,22 @@ Public Class frmYourMain
             Select Case sExt
                 Case "Bmp"
 
-                    gPrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Bmp)
+                    gPrintTreeview.DrawTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Bmp)
                 Case "Gif"
 
-                    gPrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Gif)
+                    gPrintTreeview.DrawTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Gif)
 
                 Case "Jpeg"
 
-                    gPrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Jpeg)
+                    gPrintTreeview.DrawTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Jpeg)
 
                 Case "Tiff"
 
-                    gPrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Tiff)
+                    gPrintTreeview.DrawTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Tiff)
 
                 Case "Wmf"
 
-                    gPrintTreeview.QueLoadTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Wmf)
+                    gPrintTreeview.DrawTree(TVMain).Save(sFilename, System.Drawing.Imaging.ImageFormat.Wmf)
 
                 Case Else
 

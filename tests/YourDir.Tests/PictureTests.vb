@@ -106,7 +106,7 @@ Public Class PictureTests
                 message = d.Messages.Single()
                 If IO.File.Exists(file) Then
                     Using picture As Image = Image.FromFile(file)
-                        Assert.Equal(gPrintTreeview.QueLoadTree(Find(Of TreeView)(form)).Size, picture.Size)
+                        Assert.Equal(gPrintTreeview.DrawTree(Find(Of TreeView)(form)).Size, picture.Size)
                     End Using
                 End If
             End Sub
