@@ -213,19 +213,19 @@ Public Class frmMain
 
             Dim mWidthMargin As Single
             Dim mTopMargin As Single
-            Dim mOkWidth As Integer
+            Dim mPrintHeight As Integer
 
             mTopMargin = mTreeviewPrintDoc.DefaultPageSettings.Margins.Top
             mWidthMargin = mTreeviewPrintDoc.DefaultPageSettings.Margins.Left
 
-            ' mOkWidth is the vertical extent in both branches. PaperSize is not swapped for
+            ' mPrintHeight is the vertical extent in both branches. PaperSize is not swapped for
             ' landscape, so there its Width is the page height.
             If mTreeviewPrintDoc.DefaultPageSettings.Landscape = True Then
                 ' in landscape mode the width should be Height? Weird, Huh?
                 ' So I would calculate the margins as you appear to be doing.
-                mOkWidth = mTreeviewPrintDoc.DefaultPageSettings.PaperSize.Width - mTreeviewPrintDoc.DefaultPageSettings.Margins.Left
+                mPrintHeight = mTreeviewPrintDoc.DefaultPageSettings.PaperSize.Width - mTreeviewPrintDoc.DefaultPageSettings.Margins.Left
             Else
-                mOkWidth = mTreeviewPrintDoc.DefaultPageSettings.PaperSize.Height - mTreeviewPrintDoc.DefaultPageSettings.Margins.Bottom
+                mPrintHeight = mTreeviewPrintDoc.DefaultPageSettings.PaperSize.Height - mTreeviewPrintDoc.DefaultPageSettings.Margins.Bottom
             End If
 
 
@@ -241,7 +241,7 @@ Public Class frmMain
             ' pages. Three row heights are held back, and the heading uses one of them. For
             ' example, with 16-pixel icons, a 1000 usable height and a 100 top margin: (1000 - 100
             ' - 54) \ 18 * 18 = 846, which is 47 rows.
-            mCellNew = (CInt(mOkWidth - mTopMargin - (3 * mItem)) \ CInt(mItem)) * CInt(mItem)
+            mCellNew = (CInt(mPrintHeight - mTopMargin - (3 * mItem)) \ CInt(mItem)) * CInt(mItem)
 
             mBMP = New Bitmap(mTreeviewPrintBMP.Width, CInt(mCellNew))
             mGraphics = Graphics.FromImage(mBMP)

@@ -156,7 +156,7 @@ Public Class frmYourMain
         Dim printFont As System.Drawing.Font
 
         Dim croppage, viewpage As Rectangle
-        Dim oldBitmap As Bitmap
+        Dim pageBitmap As Bitmap
 
         Dim newheight As Single
         Dim printHeight As Integer
@@ -194,11 +194,11 @@ Public Class frmYourMain
             ' rounded down to a whole multiple of yd. For example, with printHeight 1050, top
             ' margin 100 and yd 20: 1050 - 100 - 60 = 890, and 890 \ 20 * 20 = 880.
             newheight = (CInt(printHeight - y2 - 3 * yd) \ CInt(yd)) * CInt(yd)
-            oldBitmap = New Bitmap(mTreeviewPrintBMP.Width, CInt(newheight))
-            Dim g As Graphics = Graphics.FromImage(oldBitmap)
+            pageBitmap = New Bitmap(mTreeviewPrintBMP.Width, CInt(newheight))
+            Dim g As Graphics = Graphics.FromImage(pageBitmap)
             g.Clear(Color.White)
-            If Not oldBitmap.Height > (mTreeviewPrintBMP.Height - mTrieviewPrintStartY) Then
-                printHeight = oldBitmap.Height
+            If Not pageBitmap.Height > (mTreeviewPrintBMP.Height - mTrieviewPrintStartY) Then
+                printHeight = pageBitmap.Height
             Else
                 printHeight = mTreeviewPrintBMP.Height
             End If
@@ -217,9 +217,9 @@ Public Class frmYourMain
             e.Graphics.DrawString(sHeading, printFont, System.Drawing.Brushes.Black, x2, y2)
             y2 += yd
 
-            e.Graphics.DrawImage(oldBitmap, x2, y2)
+            e.Graphics.DrawImage(pageBitmap, x2, y2)
             g.Dispose()
-            oldBitmap.Dispose()
+            pageBitmap.Dispose()
             printFont.Dispose()
             If mTrieviewPrintStartY >= mTreeviewPrintBMP.Height Then
                 e.HasMorePages = False
@@ -487,7 +487,7 @@ Public Class frmYourMain
         Dim sFileName As String
         Dim I As Integer
 
-        Dim oInFile As StreamWriter
+        Dim oOutFile As StreamWriter
         Dim drRow As DataRow
         Dim sPath, sPathsplit() As String
         Dim fin As FileInfo
@@ -560,17 +560,17 @@ Public Class frmYourMain
         ' Must run after every file row has its size.
         SumFolderSizes()
         Try
-            oInFile = New System.IO.StreamWriter(sFileName)
-            oInFile.WriteLine("""Index"",""Path"",""FileName"",""Size"",""Type"",""Modified""")
+            oOutFile = New System.IO.StreamWriter(sFileName)
+            oOutFile.WriteLine("""Index"",""Path"",""FileName"",""Size"",""Type"",""Modified""")
 
 
             For Each drRow In MyExp.Rows
                 ' Size is written unquoted as a number. The LastWriteTime column goes under the
                 ' "Modified" header.
-                oInFile.WriteLine("""" & drRow.Item("Index").ToString & """" & "," & """" & drRow.Item("Path").ToString & """" & "," & """" & drRow.Item("FileName").ToString & """" & "," & drRow.Item("Size").ToString & "," & """" & drRow.Item("Type").ToString & """" & "," & """" & drRow.Item("LastWriteTime").ToString & """")
+                oOutFile.WriteLine("""" & drRow.Item("Index").ToString & """" & "," & """" & drRow.Item("Path").ToString & """" & "," & """" & drRow.Item("FileName").ToString & """" & "," & drRow.Item("Size").ToString & "," & """" & drRow.Item("Type").ToString & """" & "," & """" & drRow.Item("LastWriteTime").ToString & """")
             Next
 
-            oInFile.Close()
+            oOutFile.Close()
 
             ' The registry lookup table is rebuilt on each export and emptied again here.
             MyExp.Rows.Clear()
@@ -666,32 +666,32 @@ Public Class frmYourMain
     Private Function FilePick() As String
         FilePick = ""
 
-        Dim myNewFolderDialog As SaveFileDialog
-        Dim myNewFolder As String = ""
-        myNewFolderDialog = New SaveFileDialog
+        Dim mySaveDialog As SaveFileDialog
+        Dim myFile As String = ""
+        mySaveDialog = New SaveFileDialog
         ' Folder sizes come only from file rows. Without files in the tree, every folder sums to
         ' 0.
         If CheckFiles.Checked Then
-            myNewFolderDialog.Title = "Export - Folder sizes will be calculated"
+            mySaveDialog.Title = "Export - Folder sizes will be calculated"
 
         Else
-            myNewFolderDialog.Title = "Export - Folder sizes will not be calculated"
+            mySaveDialog.Title = "Export - Folder sizes will not be calculated"
         End If
 
-        myNewFolderDialog.DefaultExt = "csv"
+        mySaveDialog.DefaultExt = "csv"
 
-        myNewFolderDialog.FileName = ""
-        myNewFolderDialog.InitialDirectory = Environment.CurrentDirectory 'Initial location of dialog.
-        myNewFolderDialog.Filter = "Data files (*.csv)|*.csv"
-        myNewFolderDialog.FilterIndex = 2
-        myNewFolderDialog.RestoreDirectory = True
-        If myNewFolderDialog.ShowDialog = DialogResult.OK Then
-            myNewFolder = myNewFolderDialog.FileName
+        mySaveDialog.FileName = ""
+        mySaveDialog.InitialDirectory = Environment.CurrentDirectory 'Initial location of dialog.
+        mySaveDialog.Filter = "Data files (*.csv)|*.csv"
+        mySaveDialog.FilterIndex = 2
+        mySaveDialog.RestoreDirectory = True
+        If mySaveDialog.ShowDialog = DialogResult.OK Then
+            myFile = mySaveDialog.FileName
         End If
-        myNewFolder = Trim(myNewFolder)
-        myNewFolderDialog.Dispose()
-        myNewFolderDialog = Nothing
-        FilePick = myNewFolder
+        myFile = Trim(myFile)
+        mySaveDialog.Dispose()
+        mySaveDialog = Nothing
+        FilePick = myFile
     End Function
 
     'Toolbar
@@ -817,35 +817,35 @@ Public Class frmYourMain
 
     Private Function FileImageFile() As String
         Try
-            Dim myNewFolder As String = ""
-            Dim myNewFolderDialog As SaveFileDialog
+            Dim myFile As String = ""
+            Dim mySaveDialog As SaveFileDialog
 
-            myNewFolderDialog = New SaveFileDialog
-            myNewFolderDialog.Title = "Please specify image file name"
+            mySaveDialog = New SaveFileDialog
+            mySaveDialog.Title = "Please specify image file name"
 
-            myNewFolderDialog.InitialDirectory = Environment.CurrentDirectory
-            myNewFolderDialog.Filter = "Bmp (*.Bmp)|*.Bmp|Gif (*.Gif)|*.Gif|Jpeg (*.Jpeg)|*.Jpeg|Tiff (*.Tiff)|*.Tiff|Wmf (*.Wmf)|*.Wmf"
+            mySaveDialog.InitialDirectory = Environment.CurrentDirectory
+            mySaveDialog.Filter = "Bmp (*.Bmp)|*.Bmp|Gif (*.Gif)|*.Gif|Jpeg (*.Jpeg)|*.Jpeg|Tiff (*.Tiff)|*.Tiff|Wmf (*.Wmf)|*.Wmf"
 
-            myNewFolderDialog.DefaultExt = "Bmp"
+            mySaveDialog.DefaultExt = "Bmp"
 
-            myNewFolderDialog.AddExtension = True
-            myNewFolderDialog.ValidateNames = True
+            mySaveDialog.AddExtension = True
+            mySaveDialog.ValidateNames = True
 
-            myNewFolderDialog.FilterIndex = 6
+            mySaveDialog.FilterIndex = 6
 
 
-            myNewFolderDialog.RestoreDirectory = True
+            mySaveDialog.RestoreDirectory = True
 
-            If myNewFolderDialog.ShowDialog = DialogResult.OK Then
-                myNewFolder = myNewFolderDialog.FileName
+            If mySaveDialog.ShowDialog = DialogResult.OK Then
+                myFile = mySaveDialog.FileName
             End If
 
-            myNewFolderDialog.Dispose()
-            myNewFolderDialog = Nothing
+            mySaveDialog.Dispose()
+            mySaveDialog = Nothing
 
-            myNewFolder = Trim(myNewFolder)
+            myFile = Trim(myFile)
 
-            FileImageFile = Trim(myNewFolder)
+            FileImageFile = Trim(myFile)
 
         Catch ex As Exception
             FileImageFile = ""
@@ -881,43 +881,43 @@ Public Class frmYourMain
 
         Dim drRow As DataRow
         Dim iOffset As Integer
-        Dim fin As Microsoft.Win32.RegistryKey
+        Dim rkRoot As Microsoft.Win32.RegistryKey
 
         Try
-            fin = Microsoft.Win32.Registry.ClassesRoot
+            rkRoot = Microsoft.Win32.Registry.ClassesRoot
             ' Mid is 1-based and the subkey name follows a backslash. "HKEY_CLASSES_ROOT" is 17
             ' long, so character 19 is the first character of the subkey name.
-            iOffset = fin.Name.Length + 2
+            iOffset = rkRoot.Name.Length + 2
             FileTypes.Rows.Clear()
             FileTypes.AcceptChanges()
 
             Dim sSubname As String
-            Dim fin1 As Microsoft.Win32.RegistryKey
-            For Each sSubname In fin.GetSubKeyNames()
+            Dim rkSub As Microsoft.Win32.RegistryKey
+            For Each sSubname In rkRoot.GetSubKeyNames()
 
                 ' A key that can't be opened or read is passed over, and each key is closed.
                 Try
-                    fin1 = fin.OpenSubKey(sSubname)
+                    rkSub = rkRoot.OpenSubKey(sSubname)
 
                     ' Only extension keys, whose names start with a dot, are read.
-                    If Mid(fin1.Name, iOffset, 1) = "." Then
-                        sSub = Mid(fin1.Name, iOffset + 1)
+                    If Mid(rkSub.Name, iOffset, 1) = "." Then
+                        sSub = Mid(rkSub.Name, iOffset + 1)
                         bFileOpen = True
                         sPrime = ""
                         sFILETYPE = ""
                         sConTent = ""
                         Dim sNamex As String
-                        For Each sNamex In fin1.GetValueNames()
+                        For Each sNamex In rkSub.GetValueNames()
 
                             Select Case sNamex.ToLower
                                 Case ""
-                                    sPrime = RegistryToken(fin1.GetValue(sNamex).ToString)
+                                    sPrime = RegistryToken(rkSub.GetValue(sNamex).ToString)
                                 Case "noopen", "backuphiddenFiles", "cachevalue"
                                     bFileOpen = False
                                 Case "perceivedtype"
-                                    sFILETYPE = RegistryToken(fin1.GetValue(sNamex).ToString)
+                                    sFILETYPE = RegistryToken(rkSub.GetValue(sNamex).ToString)
                                 Case "content type"
-                                    sConTent = RegistryToken(fin1.GetValue(sNamex).ToString)
+                                    sConTent = RegistryToken(rkSub.GetValue(sNamex).ToString)
                             End Select
 
                         Next
@@ -956,7 +956,7 @@ Public Class frmYourMain
                     End If
                 Catch
                 Finally
-                    If Not IsNothing(fin1) Then fin1.Close()
+                    If Not IsNothing(rkSub) Then rkSub.Close()
                 End Try
             Next
             FileTypes.AcceptChanges()
