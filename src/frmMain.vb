@@ -25,7 +25,7 @@ Public Class frmMain
     Private mParentNode As TreeNode
     Private mPrintListing As Boolean
     Private mFileIsNotSaved As Boolean
-    Private mTrieviewPrintStartY As Integer
+    Private mTreeviewPrintStartY As Integer
     Private mTreeviewPrintBMP As Bitmap
     Private mCount As Integer
     Private mCountActual As Integer
@@ -233,7 +233,7 @@ Public Class frmMain
             ' captured once. Later pages reuse the same bitmap.
             If gPrintFirstTime Then
                 gPrintPageNumber = 0
-                mTrieviewPrintStartY = 0
+                mTreeviewPrintStartY = 0
                 mTreeviewPrintBMP = gPrintTreeview.DrawTree(Me.TVMain)
             End If
 
@@ -247,19 +247,19 @@ Public Class frmMain
             mGraphics = Graphics.FromImage(mBMP)
             mGraphics.Clear(Color.White) ' background color
 
-            If mBMP.Height > (mTreeviewPrintBMP.Height - mTrieviewPrintStartY) Then
+            If mBMP.Height > (mTreeviewPrintBMP.Height - mTreeviewPrintStartY) Then
                 mBottomY = mTreeviewPrintBMP.Height
             Else
                 mBottomY = mBMP.Height
             End If
 
-            mRF = New Rectangle(0, mTrieviewPrintStartY, mTreeviewPrintBMP.Width, mBottomY)
+            mRF = New Rectangle(0, mTreeviewPrintStartY, mTreeviewPrintBMP.Width, mBottomY)
             mRFT = New Rectangle(0, 0, mTreeviewPrintBMP.Width, mBottomY)
             mGraphics.DrawImage(mTreeviewPrintBMP, mRFT, mRF, GraphicsUnit.Pixel)
 
             ' On the last page mBottomY is the full bitmap height, so the start moves past the end
             ' and the check below ends the job. On any other page it moves down by one page slice.
-            mTrieviewPrintStartY += mBottomY
+            mTreeviewPrintStartY += mBottomY
 
             mTopMargin = mTreeviewPrintDoc.DefaultPageSettings.Margins.Top
 
@@ -274,7 +274,7 @@ Public Class frmMain
             mBMP.Dispose()
             mFont.Dispose()
 
-            If (mTrieviewPrintStartY) >= mTreeviewPrintBMP.Height Then
+            If (mTreeviewPrintStartY) >= mTreeviewPrintBMP.Height Then
                 ' No Remaing Pages, So Set HasMorePages To False
                 e.HasMorePages = False
                 mTreeviewPrintBMP.Dispose()
@@ -282,7 +282,7 @@ Public Class frmMain
                 gPrintFirstTime = True 'new print job
             Else
                 ' More Pages Are Left, Print From Where We Left
-                ' We Have Not Reset mTrieviewPrintStartY
+                ' We Have Not Reset mTreeviewPrintStartY
                 e.HasMorePages = True
                 gPrintFirstTime = False
             End If

@@ -40,7 +40,7 @@ Partial Class frmYourMain
         Me.bExport = New System.Windows.Forms.Button
         Me.bPic = New System.Windows.Forms.Button
         Me.bPrint = New System.Windows.Forms.Button
-        Me.bPrieview = New System.Windows.Forms.Button
+        Me.bPreview = New System.Windows.Forms.Button
         Me.bRefresh = New System.Windows.Forms.Button
         Me.ComboPaths = New System.Windows.Forms.ComboBox
         Me.Icons = New System.Windows.Forms.ImageList(Me.components)
@@ -178,18 +178,18 @@ Partial Class frmYourMain
         Me.ToolTip1.SetToolTip(Me.bPrint, "Print")
         Me.bPrint.UseVisualStyleBackColor = True
         '
-        'bPrieview
+        'bPreview
         '
-        Me.bPrieview.FlatStyle = System.Windows.Forms.FlatStyle.Popup
-        Me.bPrieview.ImageIndex = 1
-        Me.bPrieview.ImageList = Me.ToolBarImages
-        Me.bPrieview.Location = New System.Drawing.Point(48, 0)
-        Me.bPrieview.Name = "bPrieview"
-        Me.bPrieview.Size = New System.Drawing.Size(24, 26)
-        Me.bPrieview.TabIndex = 16
-        Me.bPrieview.TabStop = False
-        Me.ToolTip1.SetToolTip(Me.bPrieview, "Print preview")
-        Me.bPrieview.UseVisualStyleBackColor = True
+        Me.bPreview.FlatStyle = System.Windows.Forms.FlatStyle.Popup
+        Me.bPreview.ImageIndex = 1
+        Me.bPreview.ImageList = Me.ToolBarImages
+        Me.bPreview.Location = New System.Drawing.Point(48, 0)
+        Me.bPreview.Name = "bPreview"
+        Me.bPreview.Size = New System.Drawing.Size(24, 26)
+        Me.bPreview.TabIndex = 16
+        Me.bPreview.TabStop = False
+        Me.ToolTip1.SetToolTip(Me.bPreview, "Print preview")
+        Me.bPreview.UseVisualStyleBackColor = True
         '
         'bRefresh
         '
@@ -237,7 +237,7 @@ Partial Class frmYourMain
         Me.Panel1.Controls.Add(Me.bPic)
         Me.Panel1.Controls.Add(Me.TextBoxLimit)
         Me.Panel1.Controls.Add(Me.bPrint)
-        Me.Panel1.Controls.Add(Me.bPrieview)
+        Me.Panel1.Controls.Add(Me.bPreview)
         Me.Panel1.Controls.Add(Me.bRefresh)
         Me.Panel1.Controls.Add(Me.bDisk)
         Me.Panel1.Dock = System.Windows.Forms.DockStyle.Top
@@ -361,7 +361,7 @@ Partial Class frmYourMain
     Friend WithEvents bExport As System.Windows.Forms.Button
     Friend WithEvents bPic As System.Windows.Forms.Button
     Friend WithEvents bPrint As System.Windows.Forms.Button
-    Friend WithEvents bPrieview As System.Windows.Forms.Button
+    Friend WithEvents bPreview As System.Windows.Forms.Button
     Friend WithEvents bRefresh As System.Windows.Forms.Button
     Friend WithEvents Label2 As System.Windows.Forms.Label
     Friend WithEvents Label1 As System.Windows.Forms.Label

@@ -12,7 +12,7 @@ Public Class frmYourMain
     Private mPrintListing As Boolean
     Private mFileIsNotSaved As Boolean
     Private WithEvents mTreeviewPrintDoc As New PrintDocument
-    Private mTrieviewPrintStartY As Integer
+    Private mTreeviewPrintStartY As Integer
     Private mTreeviewPrintBMP As Bitmap
 
     Private mCount, mCountActual As Integer
@@ -182,11 +182,11 @@ Public Class frmYourMain
 
             ' bPrintFirstTime is True at the start of every job, set by PrintToPrinter,
             ' PrintDirect and the last page below. Only then is the counter reset and the tree
-            ' bitmap fetched; later pages reuse the same bitmap and advance mTrieviewPrintStartY
+            ' bitmap fetched; later pages reuse the same bitmap and advance mTreeviewPrintStartY
             ' through it.
             If bPrintFirstTime Then
                 iPrintPageNumber = 0
-                mTrieviewPrintStartY = 0
+                mTreeviewPrintStartY = 0
                 mTreeviewPrintBMP = gPrintTreeview.DrawTree(TVMain)
             End If
 
@@ -197,18 +197,18 @@ Public Class frmYourMain
             pageBitmap = New Bitmap(mTreeviewPrintBMP.Width, CInt(newheight))
             Dim g As Graphics = Graphics.FromImage(pageBitmap)
             g.Clear(Color.White)
-            If Not pageBitmap.Height > (mTreeviewPrintBMP.Height - mTrieviewPrintStartY) Then
+            If Not pageBitmap.Height > (mTreeviewPrintBMP.Height - mTreeviewPrintStartY) Then
                 printHeight = pageBitmap.Height
             Else
                 printHeight = mTreeviewPrintBMP.Height
             End If
 
-            croppage = New Rectangle(0, mTrieviewPrintStartY, mTreeviewPrintBMP.Width, printHeight)
+            croppage = New Rectangle(0, mTreeviewPrintStartY, mTreeviewPrintBMP.Width, printHeight)
             viewpage = New Rectangle(0, 0, mTreeviewPrintBMP.Width, printHeight)
             g.DrawImage(mTreeviewPrintBMP, viewpage, croppage, GraphicsUnit.Pixel)
             ' This is the running offset into the tree bitmap. Printing stops once it reaches the
             ' bitmap height.
-            mTrieviewPrintStartY = mTrieviewPrintStartY + printHeight
+            mTreeviewPrintStartY = mTreeviewPrintStartY + printHeight
 
             y2 = mTreeviewPrintDoc.DefaultPageSettings.Margins.Top
             iPrintPageNumber += 1
@@ -221,7 +221,7 @@ Public Class frmYourMain
             g.Dispose()
             pageBitmap.Dispose()
             printFont.Dispose()
-            If mTrieviewPrintStartY >= mTreeviewPrintBMP.Height Then
+            If mTreeviewPrintStartY >= mTreeviewPrintBMP.Height Then
                 e.HasMorePages = False
                 mTreeviewPrintBMP.Dispose()
                 ' This must be reset here, or the next job, such as printing from the preview
@@ -804,7 +804,7 @@ Public Class frmYourMain
         bIsLoading = False
     End Sub
 
-    Private Sub bPrieview_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bPrieview.Click
+    Private Sub bPreview_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles bPreview.Click
         If bIsLoading Then Exit Sub
         bIsLoading = True
         MaxLimit()

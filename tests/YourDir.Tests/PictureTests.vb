@@ -45,7 +45,7 @@ Public Class PictureTests
                 form.CheckFiles.Checked = True
                 form.bDisk.PerformClick()
                 log.Watch(form, Function() CInt(Member(form, "iPrintPageNumber")))
-                form.bPrieview.PerformClick()
+                form.bPreview.PerformClick()
             End Sub, PickFolder(root), Press("OK"), CloseWhen(Function() log.Done))
         Assert.Equal({1, 2, 3}, log.Numbers)
     End Sub
@@ -86,7 +86,7 @@ Public Class PictureTests
             Sub(form, d)
                 form.bDisk.PerformClick()
                 log.Watch(form, Function() CInt(Member(form, "iPrintPageNumber")))
-                form.bPrieview.PerformClick()
+                form.bPreview.PerformClick()
                 printing = Now
                 form.bPrint.PerformClick()
             End Sub, PickFolder(MakeFolder("printed", "a.txt")), Press("OK"), CloseWhen(Function() log.Done), Press("OK"))
