@@ -876,7 +876,7 @@ Public Class frmYourMain
 
     Private Sub FileTypesReadRegistry()
         Dim bFileOpen As Boolean
-        Dim sSub, sPrime, sConTent, sFILETYPE, sTemp As String
+        Dim sSub, sPrime, sContent, sPerceived, sTemp As String
 
 
         Dim drRow As DataRow
@@ -904,8 +904,8 @@ Public Class frmYourMain
                         sSub = Mid(rkSub.Name, iOffset + 1)
                         bFileOpen = True
                         sPrime = ""
-                        sFILETYPE = ""
-                        sConTent = ""
+                        sPerceived = ""
+                        sContent = ""
                         Dim sNamex As String
                         For Each sNamex In rkSub.GetValueNames()
 
@@ -915,9 +915,9 @@ Public Class frmYourMain
                                 Case "noopen", "backuphiddenFiles", "cachevalue"
                                     bFileOpen = False
                                 Case "perceivedtype"
-                                    sFILETYPE = RegistryToken(rkSub.GetValue(sNamex).ToString)
+                                    sPerceived = RegistryToken(rkSub.GetValue(sNamex).ToString)
                                 Case "content type"
-                                    sConTent = RegistryToken(rkSub.GetValue(sNamex).ToString)
+                                    sContent = RegistryToken(rkSub.GetValue(sNamex).ToString)
                             End Select
 
                         Next
@@ -931,10 +931,10 @@ Public Class frmYourMain
                         If bFileOpen And sPrime.Length > 0 And sSub.Length > 0 Then
 
                             sTemp = ""
-                            If sFILETYPE.Length > 0 Then
-                                sTemp = sFILETYPE
+                            If sPerceived.Length > 0 Then
+                                sTemp = sPerceived
                             Else
-                                sTemp = sConTent
+                                sTemp = sContent
                             End If
 
                             drRow = FileTypes.NewRow
