@@ -1,7 +1,7 @@
 Imports System.IO
 Imports Microsoft.Win32
 
-''' <summary>Export to CSV (F7, Y9) in both windows, with a file type the test writes in the registry.</summary>
+''' <summary>Export to CSV in both windows, with a file type the test writes in the registry.</summary>
 Public Class ExportTests
     Private Shared ReadOnly Csv As String = Path.Combine(Workspace, "export.csv")
 
@@ -43,7 +43,7 @@ Public Class ExportTests
     End Sub
 
     <Fact>
-    Public Sub F7_ExportWritesTheTreeWithSizesAndTypes()
+    Public Sub ExportWritesTheTreeWithSizesAndTypes()
         Dim root As String = Export(
             Sub(folder, steps) FrmMainTests.WithMain("0,1,1,1000,0,0,0,0,0,0,0",
                 Sub(form, d)
@@ -55,7 +55,7 @@ Public Class ExportTests
     End Sub
 
     <Fact>
-    Public Sub F7_WithNoTreeThereIsNothingToExport()
+    Public Sub ExportWithNoTreeSaysThereIsNothingToExport()
         FrmMainTests.WithMain("0,1,1,1000,0,0,0,0,0,0,0",
             Sub(form, d)
                 FrmMainTests.Click(form, form.butExport)
@@ -64,7 +64,7 @@ Public Class ExportTests
     End Sub
 
     <Fact>
-    Public Sub Y9_SaveToCsvWritesTheTreeWithSizesAndTypes()
+    Public Sub SaveToCsvWritesTheTreeWithSizesAndTypes()
         Dim root As String = Export(
             Sub(folder, steps) FrmYourMainTests.WithYourMain(
                 Sub(form, d)
@@ -77,7 +77,7 @@ Public Class ExportTests
     End Sub
 
     <Fact>
-    Public Sub Y9_WithNoFolderThereIsNothingToExport()
+    Public Sub SaveToCsvWithNoFolderSaysThereIsNothingToExport()
         FrmYourMainTests.WithYourMain(
             Sub(form, d)
                 form.bExport.PerformClick()

@@ -33,7 +33,7 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub F1_FirstStartShowsTheLicenceAndOnlyYesWritesTheDataFile()
+    Public Sub FirstStartShowsTheLicenceAndOnlyYesWritesTheDataFile()
         Dim folder As String = MakeFolder("f1")
         Dim window As String = Nothing
         Using program As Process = StartProgram(folder, "Software License Agreement", window)
@@ -53,7 +53,7 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub F1_LaterStartReadsTheOptionsFromTheDataFile()
+    Public Sub LaterStartReadsTheOptionsFromTheDataFile()
         WithMain("0,1,0,250,3,0,0,0,0,0,0",
             Sub(form, d)
                 Assert.True(form.CheckFiles.Checked)
@@ -64,7 +64,7 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub F2_DiskButtonBuildsTheChosenFoldersTree()
+    Public Sub DiskButtonBuildsTheChosenFoldersTree()
         Dim root As String = MakeFolder("f2", "a/one.txt", "a/b/two.txt", "c/", "top.txt")
         WithMain("0,1,1,1000,0,0,0,0,0,0,0",
             Sub(form, d)
@@ -76,7 +76,7 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub F2_CancelledFolderDialogKeepsTheTree()
+    Public Sub CancelledFolderDialogKeepsTheTree()
         Dim root As String = MakeFolder("f2cancel", "a/")
         WithMain("0,0,0,1000,0,0,0,0,0,0,0",
             Sub(form, d)
@@ -88,7 +88,7 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub F2_LevelsCutFoldersBelowTheDepth()
+    Public Sub LevelsCutFoldersBelowTheDepth()
         Dim root As String = MakeFolder("levels", "a/b/c/deep.txt", "a/b/inb.txt", "a/ina.txt")
         WithMain("0,1,0,1000,2,0,0,0,0,0,0",
             Sub(form, d)
@@ -98,7 +98,7 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub F2_LimitCutsTheTreeAndSaysSo()
+    Public Sub LimitCutsTheTreeAndSaysSo()
         Dim root As String = MakeFolder("limit", "f1.txt", "f2.txt", "f3.txt", "f4.txt", "f5.txt")
         WithMain("0,1,0,4,0,0,0,0,0,0,0",
             Sub(form, d)
@@ -109,7 +109,7 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub F3_RefreshRebuildsTheSameRootWithTheCurrentOptions()
+    Public Sub RefreshRebuildsTheSameRootWithTheCurrentOptions()
         Dim root As String = MakeFolder("f3", "a/one.txt")
         WithMain("0,0,0,1000,0,0,0,0,0,0,0",
             Sub(form, d)
@@ -128,7 +128,7 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub F9_AboutShowsTheFolderAndDataFile()
+    Public Sub AboutShowsTheFolderAndDataFile()
         WithMain("0,0,0,1000,0,0,0,0,0,0,0",
             Sub(form, d)
                 Click(form, form.butAbout)
@@ -140,7 +140,7 @@ Public Class FrmMainTests
     End Sub
 
     <Fact>
-    Public Sub F10_CloseSavesTheOptions()
+    Public Sub CloseSavesTheOptions()
         Dim folder As String = MakeFolder("f10")
         File.WriteAllText(Path.Combine(folder, "YourDir.sys"), "0,0,1,1000,0,0,0,0,0,0,0")
         Dim window As String = Nothing
@@ -161,7 +161,7 @@ Public Class FrmMainTests
     End Function
 
     <Fact>
-    Public Sub F11_LeavingTheLimitBoxResetsANonNumber()
+    Public Sub LeavingTheLimitBoxResetsANonNumber()
         WithMain("0,0,0,1000,0,0,0,0,0,0,0",
             Sub(form, d) Assert.Equal("1000/0", LimitAfterLeaving(form, "abc")))
     End Sub

@@ -19,7 +19,7 @@ Public Class FrmYourMainTests
     End Sub
 
     <Fact>
-    Public Sub Y1_NoToTheLicenceEndsTheProgramWithNothingWritten()
+    Public Sub NoToTheLicenceEndsTheProgramWithNothingWritten()
         Dim folder As String = MakeFolder("y1")
         Dim window As String = Nothing
         Using program As Process = StartProgram(folder, "Software License Agreement", window, YourMainProgram)
@@ -30,7 +30,7 @@ Public Class FrmYourMainTests
     End Sub
 
     <Fact>
-    Public Sub Y1_StartShowsThePlaceholderTreeAndDefaults()
+    Public Sub StartShowsThePlaceholderTreeAndDefaults()
         WithYourMain(
             Sub(form, d)
                 Assert.Equal("Please click on a disk button to create folder tree", form.TVMain.Nodes(0).Text)
@@ -41,7 +41,7 @@ Public Class FrmYourMainTests
     End Sub
 
     <Fact>
-    Public Sub Y2_NewFolderJoinsTheUsedFoldersOnceAndBuildsItsTree()
+    Public Sub NewFolderJoinsTheUsedFoldersOnceAndBuildsItsTree()
         Dim root As String = MakeFolder("y2", "a/one.txt", "b/")
         WithYourMain(
             Sub(form, d)
@@ -61,7 +61,7 @@ Public Class FrmYourMainTests
     End Function
 
     <Fact>
-    Public Sub Y2_AFolderThatCannotBeAccessedLeavesTheTree()
+    Public Sub AFolderThatCannotBeAccessedLeavesTheTree()
         Dim gone As String = MakeFolder("y2gone")
         Dim locked As String = MakeFolder("y2locked", "a/")
         chmod(locked, 0)
@@ -86,7 +86,7 @@ Public Class FrmYourMainTests
     End Sub
 
     <Fact>
-    Public Sub Y3_RefreshRebuildsTheCurrentFolder()
+    Public Sub RefreshRebuildsTheCurrentFolder()
         Dim root As String = MakeFolder("y3", "a/")
         WithYourMain(
             Sub(form, d)
@@ -98,7 +98,7 @@ Public Class FrmYourMainTests
     End Sub
 
     <Fact>
-    Public Sub Y4_ChoosingAnotherUsedFolderRebuildsItsTree()
+    Public Sub ChoosingAnotherUsedFolderRebuildsItsTree()
         Dim first As String = MakeFolder("y4first", "one/")
         Dim second As String = MakeFolder("y4second", "two/")
         WithYourMain(
@@ -112,7 +112,7 @@ Public Class FrmYourMainTests
     End Sub
 
     <Fact>
-    Public Sub Y5_ShowFilesRebuildsAtOnce()
+    Public Sub ShowFilesRebuildsAtOnce()
         Dim root As String = MakeFolder("y5", "a/one.txt")
         WithYourMain(
             Sub(form, d)
@@ -123,7 +123,7 @@ Public Class FrmYourMainTests
     End Sub
 
     <Fact>
-    Public Sub Y2_LimitCutsTheTreeAndSaysSo()
+    Public Sub LimitCutsTheTreeAndSaysSo()
         Dim root As String = MakeFolder("ylimit", "f1.txt", "f2.txt", "f3.txt", "f4.txt", "f5.txt")
         WithYourMain(
             Sub(form, d)
@@ -136,7 +136,7 @@ Public Class FrmYourMainTests
     End Sub
 
     <Fact>
-    Public Sub Y12_LeavingTheLimitBoxResetsANonPositiveNumber()
+    Public Sub LeavingTheLimitBoxResetsANonPositiveNumber()
         WithYourMain(
             Sub(form, d)
                 form.TextBoxLimit.Text = "-5"

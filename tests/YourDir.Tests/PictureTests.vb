@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>Print preview (F4, Y6), Print (F5, Y7) and Create image file (F6, Y8) in both windows.</summary>
+''' <summary>Print preview, Print and Create image file in both windows.</summary>
 Public Class PictureTests
 
     ''' <summary>The page numbers the program counts as it makes each page, and whether the last one came.</summary>
@@ -23,7 +23,7 @@ Public Class PictureTests
     End Function
 
     <Fact>
-    Public Sub F4_PrintPreviewShowsTheTreePageByPage()
+    Public Sub MainPrintPreviewShowsTheTreePageByPage()
         Dim root As String = LongTree()
         Dim log As New PageLog
         FrmMainTests.WithMain("0,1,0,1000,0,0,0,0,0,0,0",
@@ -37,7 +37,7 @@ Public Class PictureTests
     End Sub
 
     <Fact>
-    Public Sub Y6_PrintPreviewShowsTheTreePageByPage()
+    Public Sub YourMainPrintPreviewShowsTheTreePageByPage()
         Dim root As String = LongTree()
         Dim log As New PageLog
         FrmYourMainTests.WithYourMain(
@@ -64,7 +64,7 @@ Public Class PictureTests
     End Function
 
     <Fact>
-    Public Sub F5_PrintAfterAPreviewReachesThePrinter()
+    Public Sub MainPrintAfterAPreviewReachesThePrinter()
         Dim log As New PageLog
         Dim printing As Date
         FrmMainTests.WithMain("0,1,0,1000,0,0,0,0,0,0,0",
@@ -79,7 +79,7 @@ Public Class PictureTests
     End Sub
 
     <Fact>
-    Public Sub Y7_PrintAfterAPreviewReachesThePrinter()
+    Public Sub YourMainPrintAfterAPreviewReachesThePrinter()
         Dim log As New PageLog
         Dim printing As Date
         FrmYourMainTests.WithYourMain(
@@ -130,22 +130,22 @@ Public Class PictureTests
     End Function
 
     <Fact>
-    Public Sub F6_CreateImageFileSavesTheTreePicture()
+    Public Sub CreateImageFileSavesTheTreePicture()
         Assert.Equal(Path.Combine(Workspace, "tree.Bmp") & " created", SavePicture(False, "tree.Bmp"))
     End Sub
 
     <Fact>
-    Public Sub F6_AnotherExtensionIsAnInvalidImageFormat()
+    Public Sub CreateImageFileWithAnotherExtensionIsAnInvalidImageFormat()
         Assert.Equal(Path.Combine(Workspace, "tree.png") & " invalid image format", SavePicture(False, "tree.png"))
     End Sub
 
     <Fact>
-    Public Sub Y8_CreateAPictureSavesTheTreePicture()
+    Public Sub CreateAPictureSavesTheTreePicture()
         Assert.Equal(Path.Combine(Workspace, "yourtree.bmp") & " created", SavePicture(True, "yourtree.bmp"))
     End Sub
 
     <Fact>
-    Public Sub Y8_AnotherExtensionIsAnInvalidImageFormat()
+    Public Sub CreateAPictureWithAnotherExtensionIsAnInvalidImageFormat()
         Assert.Equal("error:" & Path.Combine(Workspace, "yourtree.jpg") & " invalid image format", SavePicture(True, "yourtree.jpg"))
     End Sub
 End Class

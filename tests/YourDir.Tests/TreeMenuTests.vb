@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>frmYourMain's tree menu (Y11), opened on the selected node as a right click opens it.</summary>
+''' <summary>frmYourMain's tree menu, opened on the selected node as a right click opens it.</summary>
 Public Class TreeMenuTests
 
     Private Shared Sub OpenMenu(form As frmYourMain, Optional nodePath As String = Nothing)
@@ -14,7 +14,7 @@ Public Class TreeMenuTests
     End Sub
 
     <Fact>
-    Public Sub Y11_MenuIsOffBeforeAFolderIsLoaded()
+    Public Sub MenuIsOffBeforeAFolderIsLoaded()
         FrmYourMainTests.WithYourMain(
             Sub(form, d)
                 OpenMenu(form)
@@ -47,17 +47,17 @@ Public Class TreeMenuTests
     End Sub
 
     <Fact>
-    Public Sub Y11_FolderZoomAsksThenMakesTheFolderTheRoot()
+    Public Sub FolderZoomAsksThenMakesTheFolderTheRoot()
         ZoomAsksThenMakesFolderATheRoot("a/b/", "a", Function(form) form.ContextMenuTVMainFolderZoom)
     End Sub
 
     <Fact>
-    Public Sub Y11_FileZoomAsksThenMakesTheFilesFolderTheRoot()
+    Public Sub FileZoomAsksThenMakesTheFilesFolderTheRoot()
         ZoomAsksThenMakesFolderATheRoot("a/one.txt", "a/one.txt", Function(form) form.ContextMenuTVMainFileZoom)
     End Sub
 
     <Fact>
-    Public Sub Y11_OpenExplorerOpensTheSelectedFolder()
+    Public Sub OpenExplorerOpensTheSelectedFolder()
         Dim root As String = MakeFolder("explorer", "a/b/")
         Dim log As String = Path.Combine(Workspace, "explorer.log")
         File.Delete(log)
