@@ -2,7 +2,7 @@
 # Stand-in for the file types of the Windows registry (host data): writes a few extension keys of
 # HKEY_CLASSES_ROOT as Windows holds them (a default value, and PerceivedType or Content Type)
 # into Mono's emulated registry, /etc/mono/registry/ClassesRoot (run it as root), where the
-# program's PrimeSetReadRegistry reads them for the Type column of the CSV export.
+# program's FileTypesReadRegistry reads them for the Type column of the CSV export.
 set -e
 root=/etc/mono/registry/ClassesRoot
 key() { # extension, default value, name of the second value, second value
